@@ -497,7 +497,7 @@ Partial Public Class Form1
             ' inserted here stay unescaped. Only a single digit is accepted, so "<INK=12>" is not
             ' converted here and is dropped by the tag strip below.
             Dim regexstring = "<INK=(?<ink>[0-9])>"
-            Dim results = Text.RegularExpressions.Regex.Matches(desc, regexstring, RegexOptions.IgnoreCase)
+            Dim results = Regex.Matches(desc, regexstring, RegexOptions.IgnoreCase)
 
             For Each mymatch As Match In results
                 Dim intinkcolour As String = mymatch.Groups("ink").Value
@@ -505,7 +505,7 @@ Partial Public Class Form1
             Next
 
             regexstring = "<PAPER=(?<paper>[0-9])>"
-            results = Text.RegularExpressions.Regex.Matches(desc, regexstring, RegexOptions.IgnoreCase)
+            results = Regex.Matches(desc, regexstring, RegexOptions.IgnoreCase)
 
             For Each mymatch As Match In results
                 Dim intpapercolour As String = mymatch.Groups("paper").Value
@@ -547,7 +547,7 @@ Partial Public Class Form1
             '%hh; Character whose ASCII code is the hexadecimal value hh
             regexstring = "%(?<hex>[0-9A-F]{2});"
 
-            results = Text.RegularExpressions.Regex.Matches(desc, regexstring, RegexOptions.IgnoreCase)
+            results = Regex.Matches(desc, regexstring, RegexOptions.IgnoreCase)
 
             For Each mymatch As Match In results
                 Dim strhex As String = mymatch.Groups("hex").Value

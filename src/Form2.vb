@@ -1,0 +1,11 @@
+''' <summary>
+''' Help dialog: a short help text and the support link, which opens the URL setting. CheckVersion
+''' sets the link's text before showing it, so the text is left as the caller set it.
+''' </summary>
+Public Class Form2
+
+    Private Sub lnkSupport_LinkClicked(sender As Object, e As LinkLabelLinkClickedEventArgs) Handles lnkSupport.LinkClicked
+        Process.Start(My.Settings.URL)
+    End Sub
+
+End Class
