@@ -355,8 +355,6 @@ Partial Public Class Form1
 		DataGridView1.Columns(1).Width = 50
 		DataGridView1.Columns(2).Width = 50
 		DataGridView1.Columns(3).Width = 50
-		DataGridView1.Columns(4).Width = 0
-		DataGridView1.Columns(5).Width = 0
 		DataGridView1.Columns(6).Width = 400
 
 		DataGridView1.Columns(4).Visible = False
