@@ -592,6 +592,7 @@ Partial Public Class Form1
 		' The timer is stopped before Chooser so it runs once per request.
 		If boolcallchooser Then
 			txtPath.Text = txtOutput.Text
+			txtOutput.Text = ""
 			boolcallchooser = False
 			Timer1.Enabled = False
 			Chooser()

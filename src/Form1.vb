@@ -354,7 +354,6 @@ Errhandler:
 
     Sub Chooser()
         If cmbFunction.Text = "Create Map File" Then
-            txtOutput.Text = ""
             ' Reset before each run. A failed translation clears it, and it is checked after
             ' translation and again before WriteOutput.
             boolvalid = True

@@ -63,7 +63,7 @@ Public NotInheritable Class Harness
 
     ''' <summary>Picks a function and a listing, then runs Chooser as Button1 does after its file dialog.</summary>
     Public Sub Choose(func As String, listing As String)
-        Ctl(Of ComboBox)("cmbFunction").Text = func
+        If Ctl(Of ComboBox)("cmbFunction").Text <> func Then Ctl(Of ComboBox)("cmbFunction").Text = func
         Ctl(Of TextBox)("txtPath").Text = listing
         Call Form.GetType().GetMethod("Chooser").Invoke(Form, Nothing)
     End Sub
@@ -110,7 +110,7 @@ Public NotInheritable Class Harness
     Public Sub Dispose() Implements IDisposable.Dispose
         Closer.Stop()
         Form.Dispose()
-        Directory.Delete(Folder, True)
+        If Environment.GetEnvironmentVariable("KEEP") Is Nothing Then Directory.Delete(Folder, True)
     End Sub
 
 End Class
