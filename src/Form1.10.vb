@@ -468,6 +468,7 @@ Partial Public Class Form1
 
 	Private Sub cmbfonts_SelectedIndexChanged(sender As Object, e As EventArgs) Handles cmbfonts.SelectedIndexChanged
 
+		boolReverseFonts = False
 		If cmbfonts.Text = "Both" Then
 			boolconvertchar1 = True
 			boolconvertchar2 = True

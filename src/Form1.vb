@@ -503,7 +503,7 @@ Errhandler:
 
         ' -z is passed only for a numeric value from 1 to 100, and only when the InPaws
         ' executable's path contains "128".
-        If IsNumeric(My.Settings.InPaws128zsetting) AndAlso My.Settings.InPaws128zsetting > 0 And My.Settings.InPaws128zsetting < 101 And startInfoFilename.Contains("128") Then
+        If IsNumeric(My.Settings.InPaws128zsetting) AndAlso My.Settings.InPaws128zsetting > 0 AndAlso My.Settings.InPaws128zsetting < 101 AndAlso startInfoFilename.Contains("128") Then
             allTextstring &= " -z " & My.Settings.InPaws128zsetting
         End If
 
