@@ -234,10 +234,9 @@ Partial Public Class Form1
 
             Next
 
-            ' The last entry is never flushed inside the loop, so it is written here with a
-            ' terminating semicolon.
+            ' The last entry is never flushed inside the loop, so it is written and closed here.
             If strVocabEntry <> "_" Then
-                SWlog.WriteLine(strAdventuronLine & ";")
+                SWlog.WriteLine(strAdventuronLine & " ] ua= [ " & strAliases & " ] }")
             End If
 
             SWlog.WriteLine("}")
@@ -294,9 +293,9 @@ Partial Public Class Form1
                     & Chr(34) & strObjectDesc & Chr(34)
                 SWlog.WriteLine(vbTab & "obj" & strObjectNo & " : " & strObjStartString & Chr(34) & strObjectDesc & Chr(34) & " ")
 
-                ' A brace block is opened only when there is a noun or a wearable flag to put in
-                ' it; otherwise the object ends with a semicolon.
-                If strNoun <> "_" Or strObjectStart <> "" Then
+                ' A brace block is opened only when there is a start place, a noun or a wearable
+                ' flag to put in it; otherwise the object ends with a semicolon.
+                If strNoun <> "_" Or strObjectStart <> "" Or strStartLoc <> "NOTCREATED" Then
                     SWlog.WriteLine(vbTab & "{")
                 End If
 
@@ -310,7 +309,7 @@ Partial Public Class Form1
                     SWlog.WriteLine(vbTab & "initially_worn = " & Chr(34) & "true" & Chr(34))
                 End If
 
-                If strNoun <> "_" Or strObjectStart <> "" Then
+                If strNoun <> "_" Or strObjectStart <> "" Or strStartLoc <> "NOTCREATED" Then
                     If strNoun <> "_" Then
                         SWlog.WriteLine(vbTab & "noun = " & strNoun)
                     End If
