@@ -9,6 +9,8 @@ Partial Public Class Form1
     Inherits System.Windows.Forms.Form
 
     Private Sub ProcessExitedHandler(sender As Object, e As EventArgs)
+        ' Exited can come before the last output lines; this waits until both streams are read.
+        CType(sender, Process).WaitForExit()
         ' Clean up the process using the common method
         If _conversionProcess IsNot Nothing Then
             CleanUpProcess()
@@ -64,6 +66,8 @@ Partial Public Class Form1
     End Sub
 
     Private Sub ProcessExitedQHandler(sender As Object, e As EventArgs)
+        ' Exited can come before the last output lines; this waits until both streams are read.
+        CType(sender, Process).WaitForExit()
         ' Clean up the process using the common method
         If _conversionProcess IsNot Nothing Then
             CleanUpQProcess()

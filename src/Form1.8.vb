@@ -580,8 +580,7 @@ Partial Public Class Form1
                 error_message = vbCrLf & "QuillToPaw Error: " & vbCrLf & ex.Message.ToString
             End If
         End Try
-        ' boolvalid is only ever cleared in this method, never set. Output is therefore written
-        ' only if it was already True on entry and nothing failed.
+        ' Chooser sets boolvalid before each run, so output is written only if nothing failed.
         If boolvalid = False Then
             If boolNotQuill = True Then
                 MsgBox("The file " & filename & " is the wrong type of UnQuill file for " & My.Application.Info.Title & "." & vbCrLf & vbCrLf &

@@ -353,10 +353,10 @@ Errhandler:
     End Sub
 
     Sub Chooser()
+        ' Reset before each run. A failed translation or parse clears it, and it is checked after
+        ' translation and again before the output is written.
+        boolvalid = True
         If cmbFunction.Text = "Create Map File" Then
-            ' Reset before each run. A failed translation clears it, and it is checked after
-            ' translation and again before WriteOutput.
-            boolvalid = True
             Dim intvalid As Integer = PrePopulateGrid(txtPath.Text)
 
             ' PrePopulateGrid returns 0 for an UnQuill listing, 1 for a PAWS listing and anything
