@@ -10,6 +10,14 @@ Public Class PawTests
         Return File.ReadAllText(Path.Combine(h.Folder, "output.paw"))
     End Function
 
+    ''' <summary>Settings that run InPaws, found at the given path, after each conversion.</summary>
+    Private Shared Function Automate(inPawsPath As String) As Action(Of Configuration.ApplicationSettingsBase)
+        Return Sub(s)
+                   s("AutomateInPaws") = True
+                   s("InPawsLocation") = inPawsPath
+               End Sub
+    End Function
+
     ''' <summary>The numbers of the CHARACTERS block, the count of fonts among them.</summary>
     Private Shared Function Characters(paw As String) As Integer()
         Dim block = Regex.Match(paw, "CHARACTERS\s*\{([^}]*)\}").Groups(1).Value
@@ -42,10 +50,7 @@ Public Class PawTests
 
     <Fact>
     Public Sub InPawsRunsOnTheNewPaw()
-        Using h As New Harness(settingsChange:=Sub(s)
-                                                   s("AutomateInPaws") = True
-                                                   s("InPawsLocation") = InPaws
-                                               End Sub)
+        Using h As New Harness(settingsChange:=Automate(InPaws))
             Dim paw = Convert(h)
             Assert.True(h.WaitFor(Function() h.Said(".tap file")))
             Dim tap = File.ReadAllBytes(Path.Combine(h.Folder, "output_paw.tap"))
@@ -58,10 +63,7 @@ Public Class PawTests
 
     <Fact>
     Public Sub MissingInPawsIsReported()
-        Using h As New Harness(settingsChange:=Sub(s)
-                                                   s("AutomateInPaws") = True
-                                                   s("InPawsLocation") = "/nowhere/inpaws.exe"
-                                               End Sub)
+        Using h As New Harness(settingsChange:=Automate("/nowhere/inpaws.exe"))
             Convert(h)
             Assert.Contains("cannot locate InPaws", h.Shown.Last())
         End Using
