@@ -420,13 +420,13 @@ Errhandler:
 
         End If
 
-        ' The default output sits beside the input file. txtOutput is set too, and DoInPawsNew
-        ' reads its input path from txtOutput.
+        ' The default output sits beside the input file. txtOutput is set too, and Timer1_Tick
+        ' reads the listing's path from txtOutput.
         If startInfoOutput = "" Then
             startInfoOutput = System.IO.Path.GetDirectoryName(txtPath.Text) & "\output_unquill.txt"
-            txtOutput.Text = startInfoOutput
             logtext &= "No output path specified for UnQuill. Using default path of: " & startInfoOutput
         End If
+        txtOutput.Text = startInfoOutput
 
         If Not System.IO.File.Exists(startInfoFilename) Then
             MsgBox("Stopping UnQuill process as PawMac cannot locate UnQuill." & vbNewLine & vbNewLine & "Please confirm UnQuill location in settings.", MsgBoxStyle.Critical, Application.ProductName)

@@ -20,6 +20,7 @@ Public Class UnQuillTests
     <Fact>
     Public Sub DroppedSnapshotIsUnQuilledAndConverted()
         Using h As New Harness()
+            Harness.Settings("UnQuillOutputPath") = Path.Combine(h.Folder, "listing.txt")
             h.Answer = Function(f)
                            If f.Name <> "frmSettings" Then Return DialogResult.Yes
                            f.Controls("txtUnQuillPath").Text = UnQuill
@@ -31,6 +32,7 @@ Public Class UnQuillTests
             Assert.Contains("Do you want to UnQuill", h.Shown(0))
             Assert.StartsWith("Settings |", h.Shown(1))
             Assert.Contains("Do you want to convert the UnQuilled file?", h.Shown(2))
+            Assert.True(File.Exists(Path.Combine(h.Folder, "listing.txt")))
             Assert.Contains("""You are in the world of mygame."";", File.ReadAllText(Path.Combine(h.Folder, "output.paw")))
         End Using
     End Sub
