@@ -24,9 +24,12 @@ Public NotInheritable Class Harness
         End Get
     End Property
 
+    ''' <summary>The folder of the test assembly, which holds the test data.</summary>
+    Private Shared ReadOnly Here As String = Path.GetDirectoryName(New Uri(GetType(Harness).Assembly.CodeBase).LocalPath)
+
     Public Shared ReadOnly Property Root As String
         Get
-            Dim dir As String = AppDomain.CurrentDomain.BaseDirectory
+            Dim dir As String = Here
             Do Until Directory.Exists(Path.Combine(dir, "stubs"))
                 dir = Path.GetDirectoryName(dir.TrimEnd("/"c))
             Loop
@@ -54,7 +57,7 @@ Public NotInheritable Class Harness
 
     ''' <summary>Copies a file from the test data into this test's folder and returns its path.</summary>
     Public Function Data(name As String, Optional change As Func(Of String, String) = Nothing) As String
-        Dim text As String = File.ReadAllText(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "data", name))
+        Dim text As String = File.ReadAllText(Path.Combine(Here, "data", name))
         If change IsNot Nothing Then text = change(text)
         Dim target As String = Path.Combine(Folder, name)
         File.WriteAllText(target, text)
