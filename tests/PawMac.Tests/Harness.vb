@@ -17,7 +17,7 @@ Public NotInheritable Class Harness
     Private ReadOnly handled As New HashSet(Of Form)
     Private WithEvents Closer As New Timer With {.Interval = 100}
 
-    ''' <summary>The program's My.Settings, reset to their defaults.</summary>
+    ''' <summary>The program's My.Settings; each Harness resets them to their defaults.</summary>
     Public Shared ReadOnly Property Settings As ApplicationSettingsBase
         Get
             Return CType(Type.GetType("PawMac.My.MySettings, PawMac").GetProperty("Default").GetValue(Nothing), ApplicationSettingsBase)
@@ -113,7 +113,7 @@ Public NotInheritable Class Harness
     Public Sub Dispose() Implements IDisposable.Dispose
         Closer.Stop()
         Form.Dispose()
-        If Environment.GetEnvironmentVariable("KEEP") Is Nothing Then Directory.Delete(Folder, True)
+        Directory.Delete(Folder, True)
     End Sub
 
 End Class
