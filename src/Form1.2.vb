@@ -319,10 +319,10 @@ Partial Public Class Form1
     End Sub
     Public Sub WriteQTPLog()
         Dim logfilename As String
-        ' The name is lowercased, and every ".paw" or ".txt" in it is replaced, not just the
-        ' extension. For example, "C:\Games\Hobbit.TXT" becomes "c:\games\hobbit.log".
-        logfilename = Replace(txtOutput.Text.ToLower, ".paw", ".log")
-        logfilename = Replace(logfilename, ".txt", ".log")
+        ' Every ".paw" or ".txt" in the name, in any case, is replaced, not just the extension;
+        ' the rest keeps its case. For example, "C:\Games\Hobbit.TXT" becomes "C:\Games\Hobbit.log".
+        logfilename = Replace(txtOutput.Text, ".paw", ".log", 1, -1, CompareMethod.Text)
+        logfilename = Replace(logfilename, ".txt", ".log", 1, -1, CompareMethod.Text)
         Try
             Dim QTPLOG As StreamWriter
             ' Encoding.Default is the system ANSI code page, not UTF-8.

@@ -135,10 +135,11 @@ Public Class PawTests
     <Fact>
     Public Sub LogIsNamedAfterTheChosenPaw()
         Using h As New Harness()
-            h.Ctl(Of TextBox)("txtOutput").Text = Path.Combine(h.Folder, "mygame.paw")
+            Dim games = Directory.CreateDirectory(Path.Combine(h.Folder, "Games")).FullName
+            h.Ctl(Of TextBox)("txtOutput").Text = Path.Combine(games, "MyGame.PAW")
             h.Choose("Convert to PAW", h.Data("game.txt"))
-            Assert.True(File.Exists(Path.Combine(h.Folder, "mygame.paw")))
-            Assert.Contains("Summary:", File.ReadAllText(Path.Combine(h.Folder, "mygame.log")))
+            Assert.True(File.Exists(Path.Combine(games, "MyGame.PAW")))
+            Assert.Contains("Summary:", File.ReadAllText(Path.Combine(games, "MyGame.log")))
         End Using
     End Sub
 
