@@ -25,7 +25,7 @@ Public NotInheritable Class Harness
     End Property
 
     ''' <summary>The folder of the test assembly, which holds the test data.</summary>
-    Private Shared ReadOnly Here As String = Path.GetDirectoryName(New Uri(GetType(Harness).Assembly.CodeBase).LocalPath)
+    Public Shared ReadOnly Here As String = Path.GetDirectoryName(New Uri(GetType(Harness).Assembly.CodeBase).LocalPath)
 
     Public Shared ReadOnly Property Root As String
         Get

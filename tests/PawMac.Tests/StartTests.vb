@@ -18,25 +18,10 @@ Public Class StartTests
     End Sub
 
     <Fact>
-    Public Sub SettingsDialogSavesAndShowsItsValues()
-        Using h As New Harness()
-            h.Answer = Function(f)
-                           f.Controls("txtInPawsPath").Text = "/opt/inpaws128.exe"
-                           f.Controls("txtzvalue").Text = "40"
-                           f.Controls("txtUnQuillOutput").Text = "/tmp/listing.txt"
-                           CType(f.Controls("chkInPawsAutomate"), CheckBox).Checked = True
-                           CType(f.Controls("btnClose"), Button).PerformClick()
-                           Return DialogResult.None
-                       End Function
-            h.Ctl(Of Button)("btnSettings").PerformClick()
-            h.Answer = Function(f) DialogResult.Cancel
-            h.Ctl(Of Button)("btnSettings").PerformClick()
-            Dim settings = Harness.Settings
-            Assert.Equal({"/opt/inpaws128.exe", "40", "/tmp/listing.txt"}, {settings("InPawsLocation"), settings("InPaws128zsetting"), settings("UnQuillOutputPath")})
-            Assert.True(CBool(settings("AutomateInPaws")))
-            Assert.Contains("/opt/inpaws128.exe", h.Shown(1))
-            Assert.Contains("/tmp/listing.txt", h.Shown(1))
-        End Using
+    Public Sub SettingsDialogValuesOutlastARestart()
+        Dim typed = {"/opt/" & Guid.NewGuid().ToString("N") & "/inpaws128.exe", "40", "/tmp/listing.txt", "True"}
+        Call New SettingsRun With {.Typed = typed}.Start()
+        Assert.Equal(typed, New SettingsRun().Start())
     End Sub
 
     <Fact>
@@ -66,4 +51,59 @@ Public Class StartTests
         End Using
     End Sub
 
+End Class
+
+''' <summary>
+''' Starts PawMac.exe as its own program (in an application domain of its own with its .exe.config, where it
+''' is the entry assembly, so that My.Settings use its user.config), opens the settings dialog once the
+''' window is up, types the values into it and presses Done (or only closes it), then closes the program.
+''' </summary>
+<Serializable>
+Public Class SettingsRun
+    Public Typed As String()
+
+    ''' <summary>Returns what the dialog showed: InPaws path, -z value, UnQuill output path, InPaws automate box.</summary>
+    Public Function Start() As String()
+        Dim exe = IO.Path.Combine(Harness.Here, "PawMac.exe")
+        Dim domain = AppDomain.CreateDomain("PawMac", Nothing, New AppDomainSetup With {.ApplicationBase = Harness.Here, .ConfigurationFile = exe & ".config"})
+        domain.DoCallBack(AddressOf WhenIdle)
+        domain.ExecuteAssembly(exe)
+        Return CType(domain.GetData("shown"), String())
+    End Function
+
+    Private Sub WhenIdle()
+        AddHandler Application.Idle, AddressOf Idle
+    End Sub
+
+    Private Sub Idle(sender As Object, e As EventArgs)
+        RemoveHandler Application.Idle, AddressOf Idle
+        Dim main = Application.OpenForms("Form1")
+        Dim closer As New Timer With {.Interval = 100}
+        AddHandler closer.Tick, Sub() Answer(main)
+        closer.Start()
+        CType(main.Controls("btnSettings"), Button).PerformClick()
+        closer.Stop()
+        main.Close()
+    End Sub
+
+    Private Sub Answer(main As Form)
+        For Each f As Form In Application.OpenForms.Cast(Of Form).Where(Function(o) o IsNot main).ToList()
+            If f.Name <> "frmSettings" Then
+                f.DialogResult = DialogResult.Cancel
+                Continue For
+            End If
+            Dim boxes = {f.Controls("txtInPawsPath"), f.Controls("txtzvalue"), f.Controls("txtUnQuillOutput"), f.Controls("chkInPawsAutomate")}
+            Dim automate = CType(boxes(3), CheckBox)
+            AppDomain.CurrentDomain.SetData("shown", {boxes(0).Text, boxes(1).Text, boxes(2).Text, automate.Checked.ToString()})
+            If Typed Is Nothing Then
+                f.Close()
+                Continue For
+            End If
+            automate.Checked = CBool(Typed(3))
+            For i = 0 To 2
+                boxes(i).Text = Typed(i)
+            Next
+            CType(f.Controls("btnClose"), Button).PerformClick()
+        Next
+    End Sub
 End Class
