@@ -5,7 +5,12 @@
 Public Class Form2
 
     Private Sub lnkSupport_LinkClicked(sender As Object, e As LinkLabelLinkClickedEventArgs) Handles lnkSupport.LinkClicked
-        Process.Start(My.Settings.URL)
+        Try
+            Process.Start(My.Settings.URL)
+        Catch ex As System.ComponentModel.Win32Exception
+            ' Mono on Linux hands no URL to the desktop, so its opener xdg-open is asked instead.
+            Process.Start("xdg-open", My.Settings.URL)
+        End Try
     End Sub
 
 End Class

@@ -1,4 +1,5 @@
 Imports System.IO
+Imports System.Reflection
 
 Public Class SiteTests
     Implements IClassFixture(Of Site)
@@ -34,6 +35,23 @@ Public Class SiteTests
         Using h As New Harness(checkversion:=True, settingsChange:=Sub(s) s("updateurl") = "http://127.0.0.1:8643/version.txt")
             Assert.Empty(h.Shown)
             Assert.True(Date.Now - started < TimeSpan.FromSeconds(6))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub HelpButtonOpensHelpWhoseLinkOpensTheSite()
+        Environment.SetEnvironmentVariable("BROWSER", "curl -so /dev/null")
+        Using h As New Harness()
+            h.Answer = Function(f)
+                           Dim link = CType(f.Controls("lnkSupport"), LinkLabel)
+                           GetType(LinkLabel).GetMethod("OnLinkClicked", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(link, {New LinkLabelLinkClickedEventArgs(link.Links(0))})
+                           Return DialogResult.Cancel
+                       End Function
+            h.Ctl(Of Button)("btnHelp").PerformClick()
+            Assert.Contains("PawMac Help", h.Shown.Single())
+            Assert.Contains("Support and downloads", h.Shown.Single())
+            Assert.True(h.WaitFor(Function() site.Log().Contains("""GET / HTTP")), site.Log())
+            Assert.True(h.Form.Visible)
         End Using
     End Sub
 

@@ -25,15 +25,6 @@ Public Class StartTests
     End Sub
 
     <Fact>
-    Public Sub HelpButtonOpensHelpWithSupportLink()
-        Using h As New Harness()
-            h.Ctl(Of Button)("btnHelp").PerformClick()
-            Assert.Contains("PawMac Help", h.Shown.Single())
-            Assert.Contains("Support and downloads", h.Shown.Single())
-        End Using
-    End Sub
-
-    <Fact>
     Public Sub TruncationWithoutModeStopsBeforeTheFileDialog()
         Using h As New Harness()
             h.Ctl(Of TextBox)("txtMaxLen").Text = "100"
