@@ -24,7 +24,7 @@ Public NotInheritable Class Harness
         End Get
     End Property
 
-    ''' <summary>The folder of the test assembly, which holds the test data.</summary>
+    ''' <summary>The folder of the test assembly, which holds the test data and PawMac.exe.</summary>
     Public Shared ReadOnly Here As String = Path.GetDirectoryName(New Uri(GetType(Harness).Assembly.CodeBase).LocalPath)
 
     Public Shared ReadOnly Property Root As String
