@@ -208,6 +208,7 @@ Partial Public Class Form1
 			'check each line in turn
 			'a single word could itself exceed 32 chars, which is not handled here
 			For Each st As String In sptext
+				intMaxChars = 32
 				If st.Length > 32 Then
 					While intMaxChars <= st.Length
 						strchar = st.Substring(intMaxChars - 1, 1)

@@ -78,7 +78,7 @@ Partial Public Class Form1
             ' Limits above 100 are capped, so 100 or more blanks every row, and zero or a negative
             ' value blanks none.
             If chkTopPercent.Checked And IsNumeric(txtMaxLen.Text) And booltruncateLocations Then
-                Dim intmaxlen As Integer = Convert.ToInt32(txtMaxLen.Text)
+                Dim intmaxlen As Integer = CInt(txtMaxLen.Text)
                 If intmaxlen > 100 Then
                     intmaxlen = 100
                 End If
@@ -139,7 +139,7 @@ Partial Public Class Form1
             quilledmessage = masterrow.Item(1) 'message
 
             If chkTopPercent.Checked And IsNumeric(txtMaxLen.Text) And booltruncateMessages Then
-                Dim intmaxlen As Integer = Convert.ToInt32(txtMaxLen.Text)
+                Dim intmaxlen As Integer = CInt(txtMaxLen.Text)
                 If intmaxlen > 100 Then
                     intmaxlen = 100
                 End If
@@ -369,6 +369,7 @@ Partial Public Class Form1
                 ' VERB. The flag only resets after a group is flushed.
                 If tblQTPEvent.Select("QuillEventVerb = '" & quilledmessage & "'").Length > 0 Then
                     vocabIsNoun = "VERB "
+                    outline = outline.Replace(vbTab & "NOUN ", vbTab & vocabIsNoun)
                 End If
 
             Else
@@ -389,8 +390,8 @@ Partial Public Class Form1
         Next
 
         ' The loop writes a group only when the next one begins, so the last group is flushed
-        ' here.
-        If quilledmessage <> "_" Then
+        ' here, unless "_" is its only word.
+        If quilledmessage <> "_" Or outline.Contains(",") Then
             qtpfile.WriteLine(outline & ";")
         End If
 
@@ -507,8 +508,8 @@ Partial Public Class Form1
                     linestart = charset2list(i) & ", "
                 ElseIf i = charset2list.Count - 1 Then
                     ' Only charset 2 ends without a trailing comma, and it closes the list
-                    ' whenever it is written.
-                    qtpfile.WriteLine(vbTab & linestart & charset2list(i))
+                    ' unless charset 1 follows it.
+                    qtpfile.WriteLine(vbTab & linestart & charset2list(i) & If(charset1list.Count > 0 And boolconvertchar1 And boolReverseFonts, ", ", ""))
                     linestart = ""
                 Else
                     linestart = linestart & charset2list(i) & ", "

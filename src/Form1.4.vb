@@ -61,7 +61,7 @@ Partial Public Class Form1
             QTPFile.WriteLine("LOCATION " & qloc1)
             QTPFile.WriteLine("{")
             If chkTopPercent.Checked And IsNumeric(txtMaxLen.Text) And booltruncateLocations Then
-                QPTopLimit = Convert.ToInt32(txtMaxLen.Text)
+                QPTopLimit = CInt(txtMaxLen.Text)
                 If QPTopLimit > 100 Then QPTopLimit = 100
                 ' Rows are sorted longest first and QTPTotal counts the rows already written, so
                 ' the leading share of rows is emptied. With 50 rows and a limit of 10, rows 0 to
@@ -110,7 +110,7 @@ Partial Public Class Form1
             qmessid = gridrow.Item(0)
             qmesscont = gridrow.Item(1)
             If chkTopPercent.Checked And IsNumeric(txtMaxLen.Text) And booltruncateMessages Then
-                QPTopLimit = Convert.ToInt32(txtMaxLen.Text)
+                QPTopLimit = CInt(txtMaxLen.Text)
                 If QPTopLimit > 100 Then QPTopLimit = 100
                 ' QTPTotal only grows while rows are being emptied. The first kept row stops the
                 ' count, so this gives the same split as the location loop.
@@ -320,6 +320,7 @@ Partial Public Class Form1
                 ' A group is written as VERB if any of its words is a verb in the RESPONSE table.
                 If tblQTPEvent.Select("QuillEventVerb = '" & qmesscont & "'").Length > 0 Then
                     currentNVverb = "VERB "
+                    currentline = currentline.Replace(vbTab & "NOUN ", vbTab & currentNVverb)
                 End If
             Else
                 If currentline <> "" Then
@@ -336,8 +337,8 @@ Partial Public Class Form1
             End If
 
         Next
-        ' The last group is only written here. It is skipped when the last word is "_".
-        If qmesscont <> "_" Then
+        ' The last group is only written here. It is skipped when "_" is its only word.
+        If qmesscont <> "_" Or currentline.Contains(",") Then
             QTPFile.WriteLine(currentline & ";")
         End If
 
@@ -426,8 +427,9 @@ Partial Public Class Form1
                     charsetstring = charset2list.Item(i) & ", "
 
                 ElseIf i = charset2list.Count - 1 Then
-                    ' The last charset 2 value has no trailing comma, unlike the other lists.
-                    QTPFile.WriteLine(vbTab & charsetstring & charset2list.Item(i))
+                    ' The last charset 2 value has no trailing comma, unlike the other lists, unless
+                    ' charset 1 follows it.
+                    QTPFile.WriteLine(vbTab & charsetstring & charset2list.Item(i) & If(charset1list.Count > 0 And boolconvertchar1 And boolReverseFonts, ", ", ""))
                     charsetstring = ""
                 Else
                     charsetstring = charsetstring & charset2list.Item(i) & ", "

@@ -234,8 +234,9 @@ Partial Public Class Form1
 
             Next
 
-            ' The last entry is never flushed inside the loop, so it is written and closed here.
-            If strVocabEntry <> "_" Then
+            ' The last entry is never flushed inside the loop, so it is written and closed here,
+            ' unless "_" is its only word.
+            If strVocabEntry <> "_" Or strAdventuronLine.Contains(",") Then
                 SWlog.WriteLine(strAdventuronLine & " ] ua= [ " & strAliases & " ] }")
             End If
 
@@ -382,10 +383,13 @@ Partial Public Class Form1
 
             strMessageOut = strMessageOut & "Saved initial output to: " & vbNewLine & vbNewLine & strFileName & vbNewLine & vbNewLine
 
-            ' The second file's name comes from the first by swapping "_a." for "_b.". If the
-            ' first name lacks "_a.", the Replace changes nothing and the same path is reopened
-            ' with append False, so the 'a' output is overwritten.
-            strFileName = strFileName.Replace("_a.", "_b.")
+            ' The second file's name comes from the first by swapping "_a." for "_b.". A first
+            ' name without "_a." gets "_b" before its extension, so the 'a' output is kept.
+            If strFileName.Contains("_a.") Then
+                strFileName = strFileName.Replace("_a.", "_b.")
+            Else
+                strFileName = Path.ChangeExtension(strFileName, Nothing) & "_b" & Path.GetExtension(strFileName)
+            End If
 
             SWlog = My.Computer.FileSystem.OpenTextFileWriter(strFileName, False, System.Text.Encoding.Default)
             SWlog.WriteLine("##part_b##")

@@ -174,7 +174,7 @@ Partial Public Class Form1
         ' This drops the trailing comma, giving e.g. QuillLocNo Not In ( 93,94,135 ).
         strWhere = strWhere.Substring(0, strWhere.Length - 1) & " )"
         'now see the amount of rows that match next search
-        Dim rows As DataRow() = tblQTPLocations.Select(strWhere)
+        Dim rows As DataRow() = If(rowcount = 0, rowsToMatch, tblQTPLocations.Select(strWhere))
         Dim rowcount2 As Integer = rows.Length
 
 

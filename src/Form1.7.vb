@@ -60,7 +60,7 @@ Partial Public Class Form1
             ' keeps it. For a limit of 10, 11 characters are taken and the 11th is dropped unless
             ' it is "}". A limit of -1 or below gives maxlen 0 or less and leaves the text as it
             ' is.
-            Dim maxlen As Integer = Convert.ToInt32(txtMaxLen.Text) + 1
+            Dim maxlen As Integer = CInt(txtMaxLen.Text) + 1
             If maxlen > 0 And maxlen < Len(strText) Then
                 'truncate it
                 strText = strText.Substring(0, maxlen)

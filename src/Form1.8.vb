@@ -338,44 +338,47 @@ Partial Public Class Form1
                         ' give the number in token 7 with its full stop removed. 7 tokens give
                         ' 9999. 6 tokens give 9998 when the last is "carried." and 9997 otherwise.
                         ' Any other count leaves 0.
-                        line = Regex.Replace(line, " {2,}", " ")
-                        Dim words() As String = line.Split(New String() {" "}, StringSplitOptions.None)
-                        Dim Second_strObjectLoc As Integer
-                        If words.Length = 7 Then
-                            Second_strObjectLoc = 9999
-                        ElseIf words.Length = 6 Then
-                            If words(5) = "carried." Then
-                                Second_strObjectLoc = 9998
-                            Else
-                                Second_strObjectLoc = 9997
+                        ' A header read where the description should be starts the next object.
+                        Do
+                            line = Regex.Replace(line, " {2,}", " ")
+                            Dim words() As String = line.Split(New String() {" "}, StringSplitOptions.None)
+                            Dim Second_strObjectLoc As Integer
+                            If words.Length = 7 Then
+                                Second_strObjectLoc = 9999
+                            ElseIf words.Length = 6 Then
+                                If words(5) = "carried." Then
+                                    Second_strObjectLoc = 9998
+                                Else
+                                    Second_strObjectLoc = 9997
+                                End If
+                            ElseIf words.Length = 8 Then
+                                Second_strObjectLoc = Replace(words(7), ".", "")
                             End If
-                        ElseIf words.Length = 8 Then
-                            Second_strObjectLoc = Replace(words(7), ".", "")
-                        End If
 
-                        Dim strObjectNo As String = Trim(words(2))
-                        line = FileStream.ReadLine
-                        line = line.TrimEnd()
+                            Dim strObjectNo As String = Trim(words(2))
+                            line = FileStream.ReadLine
+                            line = line.TrimEnd()
 
-                        ' This strips a fixed padding run of 44 spaces before ";" from the
-                        ' description line.
-                        line = line.Replace("                                            ;", "")
-                        Dim strObjectDesc As String
-                        If chkControlCode.Checked = True Then
-                            strObjectDesc = ScrubRoom(line, True, True)
-                        Else
-                            strObjectDesc = ParsePaw(line, False)
-                        End If
-                        ' If the line after the header is another "is initially" line, the object
-                        ' has no description and no row is added.
-                        If line.Contains("is initially") = False Then
-                            Dim newRow As DataRow = tblQTPObjects.NewRow
-                            newRow.Item(0) = strObjectNo
-                            newRow.Item(1) = Second_strObjectLoc
-                            newRow.Item(2) = strObjectDesc
-                            newRow.Item(3) = "_"
-                            tblQTPObjects.Rows.Add(newRow)
-                        End If
+                            ' This strips a fixed padding run of 44 spaces before ";" from the
+                            ' description line.
+                            line = line.Replace("                                            ;", "")
+                            Dim strObjectDesc As String
+                            If chkControlCode.Checked = True Then
+                                strObjectDesc = ScrubRoom(line, True, True)
+                            Else
+                                strObjectDesc = ParsePaw(line, False)
+                            End If
+                            ' If the line after the header is another "is initially" line, the object
+                            ' has no description and no row is added.
+                            If line.Contains("is initially") = False Then
+                                Dim newRow As DataRow = tblQTPObjects.NewRow
+                                newRow.Item(0) = strObjectNo
+                                newRow.Item(1) = Second_strObjectLoc
+                                newRow.Item(2) = strObjectDesc
+                                newRow.Item(3) = "_"
+                                tblQTPObjects.Rows.Add(newRow)
+                            End If
+                        Loop While line.Contains("is initially")
                     ElseIf line.StartsWith("static char") Then
                         line = Regex.Replace(line, " {2,}", " ")
                         Dim words() As String = line.Split(New String() {" "}, StringSplitOptions.None)
@@ -518,15 +521,15 @@ Partial Public Class Form1
                             ' The line is split on single spaces without collapsing, so runs of
                             ' spaces give empty tokens. As a result, "named" may be token 3, 4 or
                             ' 5; the number comes just before it and the name just after.
-                            If strobjwords(5) = "named" Then
-                                strobjno = strobjwords(4)
-                                strobjname = strobjwords(6)
+                            If strobjwords(3) = "named" Then
+                                strobjno = strobjwords(2)
+                                strobjname = strobjwords(4)
                             ElseIf strobjwords(4) = "named" Then
                                 strobjno = strobjwords(3)
                                 strobjname = strobjwords(5)
-                            ElseIf strobjwords(3) = "named" Then
-                                strobjno = strobjwords(2)
-                                strobjname = strobjwords(4)
+                            ElseIf strobjwords(5) = "named" Then
+                                strobjno = strobjwords(4)
+                                strobjname = strobjwords(6)
                             End If
                             ' A "_" name leaves the default "_" that was set when the object row
                             ' was added. Only objects already read from an "is initially" entry

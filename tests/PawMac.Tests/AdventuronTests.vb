@@ -41,18 +41,20 @@ Public Class AdventuronTests
     <Fact>
     Public Sub TextOptionsAndOutputNames()
         Using h As New Harness()
-            Dim listing = h.Data("game.txt", Function(t) t.Replace("      The lamp is lit.", "      The lamp is lit.<,>It glows."))
-            Dim outputs = {"chosen_b.txt", "chosen_b.txt", "mygame.paw"}
-            Dim options = {"", "chkNewLine", "chksingleline"}
-            Dim expected = {"mess0 : string ""The lamp is lit.\nIt glows."";", "mess0 : string ""The lamp is lit. It glows."";", "mess0 : string ""^n^The lamp is lit.\nIt glows.^m^"";"}
-            Dim written = {"chosen_a.txt", "chosen_a.txt", "output_avon_a.txt"}
+            Dim listing = h.Data("game.txt", Function(t) t.Replace("      The lamp is lit.", "      The lamp is lit.<,>It glows.").Replace("Word  33: EXAM", "Word  33: EXAM" & vbLf & "7dbd: Word  33: _"))
+            Dim outputs = {"chosen_b.txt", "chosen_b.txt", "mygame.paw", "mygame.txt"}
+            Dim options = {"", "chkNewLine", "chksingleline", ""}
+            Dim expected = {"mess0 : string ""The lamp is lit.\nIt glows."";", "mess0 : string ""The lamp is lit. It glows."";", "mess0 : string ""^n^The lamp is lit.\nIt glows.^m^"";", "mess0 : string ""^n^The lamp is lit.\nIt glows.^m^"";"}
+            Dim written = {"chosen_a.txt", "chosen_a.txt", "output_avon_a.txt", "mygame.txt"}
+            Dim second = {"chosen_b.txt", "chosen_b.txt", "output_avon_b.txt", "mygame_b.txt"}
             h.Ctl(Of ComboBox)("cmbFunction").Text = "Convert to Adventuron"
-            For i = 0 To 2
+            For i = 0 To 3
                 If options(i) <> "" Then h.Tick(options(i))
                 h.Ctl(Of TextBox)("txtOutput").Text = Path.Combine(h.Folder, outputs(i))
                 h.Choose("Convert to Adventuron", listing)
                 Assert.Contains(expected(i), File.ReadAllText(Path.Combine(h.Folder, written(i))))
-                Assert.Contains("on_command {", File.ReadAllText(Path.Combine(h.Folder, written(i).Replace("_a.", "_b."))))
+                Assert.Contains("aliases =[ ""EXAM"", ""_"" ] ua= [ ""EXAM"" ] }", File.ReadAllText(Path.Combine(h.Folder, written(i))))
+                Assert.Contains("on_command {", File.ReadAllText(Path.Combine(h.Folder, second(i))))
             Next
         End Using
     End Sub

@@ -21,6 +21,7 @@ Public Class PawTests
     ''' <summary>The numbers of the CHARACTERS block, the count of fonts among them.</summary>
     Private Shared Function Characters(paw As String) As Integer()
         Dim block = Regex.Match(paw, "CHARACTERS\s*\{([^}]*)\}").Groups(1).Value
+        Assert.DoesNotMatch("\d\s+\d", block)
         Return Regex.Matches(block, "\d+").Cast(Of Match).Select(Function(m) CInt(m.Value)).ToArray()
     End Function
 
@@ -49,6 +50,21 @@ Public Class PawTests
     End Sub
 
     <Fact>
+    Public Sub EveryObjectAndVocabularyGroupIsWritten()
+        Using h As New Harness()
+            Dim paw = Convert(h, h.Data("game.txt", Function(t) t.Replace(Space(44) & ";A lamp" & vbLf, "") _
+                .Replace("7dc6: Object   4", "7dc5: Object 100 is initially in room   2." & vbLf & Space(44) & ";A box" & vbLf & "7dc6: Object   4") _
+                .Replace("named _", "named _" & vbLf & "7dd2: Object 100 named BOX") _
+                .Replace("7dba: Word  32: I", "7db9: Word  32: INVE" & vbLf & "7dba: Word  32: I") _
+                .Replace("Word  33: EXAM", "Word  33: EXAM" & vbLf & "7dbd: Word  33: _")))
+            Assert.Contains("OBJECT 1" & vbLf & "{" & vbLf & vbTab & """A coat"";", paw)
+            Assert.Contains("WORDS BOX _;", paw)
+            Assert.Contains("VERB 34: ""INVE"",""I"";", paw)
+            Assert.Contains("VERB 35: ""EXAM"",""_"";", paw)
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub InPawsRunsOnTheNewPaw()
         Using h As New Harness(settingsChange:=Automate(InPaws))
             Dim paw = Convert(h)
@@ -72,7 +88,7 @@ Public Class PawTests
     <Fact>
     Public Sub TruncationCutsTextsOrEmptiesTheLongest()
         Using h As New Harness()
-            h.Ctl(Of TextBox)("txtMaxLen").Text = "20"
+            h.Ctl(Of TextBox)("txtMaxLen").Text = "20.4"
             h.Ctl(Of ComboBox)("cmbTruncate").Text = "Messages"
             Dim paw = Convert(h)
             Assert.Contains(vbTab & "2: ""This is a very long"";", paw)
@@ -80,7 +96,7 @@ Public Class PawTests
             Assert.Contains("Messages truncated: 1", h.Shown.Last())
 
             h.Tick("chkTopPercent")
-            h.Ctl(Of TextBox)("txtMaxLen").Text = "40"
+            h.Ctl(Of TextBox)("txtMaxLen").Text = "40.4"
             h.Ctl(Of ComboBox)("cmbTruncate").Text = "Both"
             paw = Convert(h)
             Assert.DoesNotContain("crater", paw.Substring(paw.IndexOf("LOCATION"), paw.IndexOf("MESSAGES") - paw.IndexOf("LOCATION")))
@@ -112,8 +128,9 @@ Public Class PawTests
             h.Tick("chkControlCode")
             h.Tick("chkSmartJustify")
             h.Tick("chkVerbose")
-            Dim paw = Convert(h)
+            Dim paw = Convert(h, h.Data("game.txt", Function(t) t.Replace(";You are in a tunnel.", ";You crawl along a narrow passage in the rock.<,>Its walls drip with cold water and moss.")))
             Assert.Contains("* _: AT 3 GOTO 0 CHARSET 2;", paw)
+            Assert.Contains("""You crawl along a narrow passage in the rock.{7}Its walls drip with cold water a nd moss."";", paw)
             Assert.Contains("* _: AT 1 CHARSET 1;", paw)
             Assert.Contains("""You are in the crater. A path le ads north."";", paw)
             Assert.Contains("Sentences smart justified:", h.Shown.Last())
