@@ -96,10 +96,7 @@ Partial Public Class Form1
 
 		' Collapses the spaces left where codes {130} to {169} were removed.
 		pattern = "[ ]{2,}"
-		result = Regex.Matches(desc, pattern, RegexOptions.IgnoreCase)
-		For Each m In result
-			desc = desc.Replace(m.ToString, " ")
-		Next
+		desc = Regex.Replace(desc, pattern, " ")
 
 		desc = desc.Replace("&copy;", "\u00a9")
 		desc = desc.Replace("&amp;", "&")
@@ -152,7 +149,7 @@ Partial Public Class Form1
 			If ix > 0 And ix <> ix2 And ix <> ix3 Then
 				strNewText = strNewText.Remove(ix, 1)
 				strNewText = strNewText.Insert(ix, "\\")
-				i = i + 2
+				i = i + 1
 			End If
 			i = strNewText.IndexOf("\", i + 1)
 
@@ -249,10 +246,7 @@ Partial Public Class Form1
 		Next
 
 		pattern = "[ ]{2,}"
-		result = Regex.Matches(newDesc, pattern, RegexOptions.IgnoreCase)
-		For Each m In result
-			newDesc = newDesc.Replace(m.ToString, " ")
-		Next
+		newDesc = Regex.Replace(newDesc, pattern, " ")
 
 		' Moves a space that landed between a backslash and its quote back in front, so the escape
 		' \" stays intact.
@@ -607,7 +601,7 @@ Partial Public Class Form1
 	''' </summary>
 	Public Sub PhoneHome()
 		Dim appVersion As Version = System.Reflection.Assembly.GetExecutingAssembly().GetName().Version
-		Dim strDetails As String = "?ver=" & appVersion.ToString & "&sna=" + snaName & "&loc0=" & LocationZeroText
+		Dim strDetails As String = "?ver=" & appVersion.ToString & "&sna=" + Uri.EscapeDataString(snaName) & "&loc0=" & Uri.EscapeDataString(LocationZeroText)
 
 		Dim myString As String = "PawMac was unable to process this UnQuill file." _
 					& vbCrLf & vbCrLf & "Can the app send" _

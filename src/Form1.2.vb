@@ -224,8 +224,8 @@ Partial Public Class Form1
             End If
         End If
         'Now we have the output file sorted, we need to still make sure we get something written to the file.
+        Dim VBTRIZOUT As StreamWriter
         Try
-            Dim VBTRIZOUT As StreamWriter
             ' False means an existing file is overwritten, not appended to.
             VBTRIZOUT = My.Computer.FileSystem.OpenTextFileWriter(outputfile, False)
             VBTRIZOUT.WriteLine(My.Settings.trizbortstart)
@@ -310,6 +310,7 @@ Partial Public Class Form1
             VBTRIZOUT.WriteLine(My.Settings.trizbortend)
             VBTRIZOUT.Close()
         Catch ex As Exception
+            If VBTRIZOUT IsNot Nothing Then VBTRIZOUT.Close()
             MsgBox("Unable to save output due to an error: " & ex.Message, vbExclamation + vbOKOnly, My.Application.Info.Title)
             Exit Sub
         End Try

@@ -535,8 +535,9 @@ Partial Public Class Form1
             SWlog.Close()
             PopGrid(tblQTPStatus, "none")
         Catch ex As Exception
-            ' Any failure while writing either file ends the method here, so no summary is shown
-            ' or logged.
+            ' Any failure while writing either file closes it and ends the method here, so no
+            ' summary is shown or logged.
+            If SWlog IsNot Nothing Then SWlog.Close()
             MsgBox("Unable to save output due to an error: " & ex.Message, MsgBoxStyle.Exclamation, My.Application.Info.Title)
             Exit Sub
         End Try

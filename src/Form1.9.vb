@@ -296,7 +296,7 @@ Partial Public Class Form1
                         ' Following lines up to a blank one are further exits of the same room,
                         ' written as direction then destination.
                         Do While Not boolcompleted
-                            strLine = oSR.ReadLine.TrimEnd
+                            strLine = (oSR.ReadLine & "").TrimEnd
                             If strLine = "" Then
                                 boolcompleted = True
                                 Exit Do

@@ -299,8 +299,7 @@ Partial Public Class Form1
         vercodeend = InStr(vercodestart, latestversion, "]")
         If vercodestart > 0 And vercodeend > vercodestart Then
 
-            arrVerCodeNum = latestversion.Split(CType(":", Char))
-            strVerCodeNumber = arrVerCodeNum(1).Replace("]", "")
+            strVerCodeNumber = Mid(latestversion, vercodestart + 11, vercodeend - vercodestart - 11)
             arrVerCodeNum = strVerCodeNumber.Split(CType(".", Char))
             verSplitter = arrVerCodeNum.Length - 1
 
