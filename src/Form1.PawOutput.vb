@@ -15,7 +15,7 @@ Partial Public Class Form1
         Dim InPQLocCount As Integer = 0
         Dim InPQMessageCount As Integer = 0
         Dim InPRespCount As Integer = 0
-        Dim qloc1, qloc2, qmessid, qmesscont As String
+        Dim qlocno, qlocdesc, qmessid, qmesscont, qwordno, qword As String
         Dim QTPFile As IO.StreamWriter
         Dim qfilename As String
         If txtOutput.Text = "" Then
@@ -28,24 +28,24 @@ Partial Public Class Form1
         End If
 
 
-        Dim charsetstring, vvv As String
+        Dim charsetstring, qtpstart, replacement As String
         Dim savefont As Integer = 0
         Dim QTPTotal, QPTopLimit As Integer
-        vvv = My.Settings.QTPStart
-        vvv = Replace(vvv, "YYY", "Created by " & My.Application.Info.ProductName & " " & My.Application.Info.Version.ToString & vbTab & vbTab)
-        vvv = Replace(vvv, "ZZZ", My.Settings.URL & vbTab & vbTab)
+        qtpstart = My.Settings.QTPStart
+        qtpstart = Replace(qtpstart, "YYY", "Created by " & My.Application.Info.ProductName & " " & My.Application.Info.Version.ToString & vbTab & vbTab)
+        qtpstart = Replace(qtpstart, "ZZZ", My.Settings.URL & vbTab & vbTab)
         ' The file is overwritten, not appended, using the system's default ANSI code page.
         QTPFile = My.Computer.FileSystem.OpenTextFileWriter(qfilename, False, System.Text.Encoding.Default)
         ' The header template must contain "CHARSET: 0;" for the charset number to be set.
         ' Otherwise it is written unchanged.
         If charset2list.Count > 0 And boolconvertchar2 Then
-            QTPFile.WriteLine(Replace(vvv, "CHARSET: 0;", "CHARSET: 2;"))
+            QTPFile.WriteLine(Replace(qtpstart, "CHARSET: 0;", "CHARSET: 2;"))
             savefont = 2
         ElseIf charset1list.Count > 0 And boolconvertchar1 Then
-            QTPFile.WriteLine(Replace(vvv, "CHARSET: 0;", "CHARSET: 1;"))
+            QTPFile.WriteLine(Replace(qtpstart, "CHARSET: 0;", "CHARSET: 1;"))
             savefont = 1
         Else
-            QTPFile.WriteLine(vvv)
+            QTPFile.WriteLine(qtpstart)
         End If
         QTPTotal = 0
         If chkTopPercent.Checked Then
@@ -55,10 +55,10 @@ Partial Public Class Form1
             tblQTPLocations = tblQTPLocations.DefaultView.ToTable()
         End If
         For Each gridrow As DataRow In tblQTPLocations.Rows
-            qloc1 = CStr(gridrow.Item("QuillLocNo"))
-            qloc2 = gridrow.Item("RoomDescFull") & ""
+            qlocno = CStr(gridrow.Item("QuillLocNo"))
+            qlocdesc = gridrow.Item("RoomDescFull") & ""
             QTPFile.WriteLine("")
-            QTPFile.WriteLine("LOCATION " & qloc1)
+            QTPFile.WriteLine("LOCATION " & qlocno)
             QTPFile.WriteLine("{")
             If chkTopPercent.Checked And IsNumeric(txtMaxLen.Text) And booltruncateLocations Then
                 QPTopLimit = CInt(txtMaxLen.Text)
@@ -68,27 +68,27 @@ Partial Public Class Form1
                 ' 4 are emptied (4/50*100 = 8) and row 5 is kept (5/50*100 = 10).
                 If QTPTotal / tblQTPLocations.Rows.Count * 100 < QPTopLimit Then
                     QTPFile.WriteLine(vbTab & Chr(34) & Chr(34) & ";")
-                    UpdateLog("Location: " & " " & qloc1 & " - " & qloc2 & " was updated to: " & "{EMPTY}")
+                    UpdateLog("Location: " & " " & qlocno & " - " & qlocdesc & " was updated to: " & "{EMPTY}")
                     InPQLocCount = InPQLocCount + 1
                 Else
-                    QTPFile.WriteLine(vbTab & Chr(34) & qloc2 & Chr(34) & ";")
+                    QTPFile.WriteLine(vbTab & Chr(34) & qlocdesc & Chr(34) & ";")
                 End If
             ElseIf chkTopPercent.Checked = False And IsNumeric(txtMaxLen.Text) And booltruncateLocations Then
-                QTPFile.WriteLine(vbTab & Chr(34) & Trunco(qloc2, False) & Chr(34) & ";")
+                QTPFile.WriteLine(vbTab & Chr(34) & Trunco(qlocdesc, False) & Chr(34) & ";")
                 ' The change is logged and counted only when truncation actually shortened the
                 ' text.
-                If Trunco(qloc2, False) <> qloc2 And booltruncateLocations Then
-                    UpdateLog("Location: " & " " & qloc1 & " - " & qloc2 & " was updated to: " & Trunco(qloc2, False))
+                If Trunco(qlocdesc, False) <> qlocdesc And booltruncateLocations Then
+                    UpdateLog("Location: " & " " & qlocno & " - " & qlocdesc & " was updated to: " & Trunco(qlocdesc, False))
                     InPQLocCount = InPQLocCount + 1
                 End If
             Else
-                QTPFile.WriteLine(vbTab & Chr(34) & qloc2 & Chr(34) & ";")
+                QTPFile.WriteLine(vbTab & Chr(34) & qlocdesc & Chr(34) & ";")
             End If
-            Dim gridrows12 As DataRow()  'select 2nd fields in table
-            gridrows12 = tblQTPJoins.Select("QuillLocNo = '" & qloc1 & "'")
-            If gridrows12.Length > 0 Then  'do if fields exist
+            Dim joinrows As DataRow()
+            joinrows = tblQTPJoins.Select("QuillLocNo = '" & qlocno & "'")
+            If joinrows.Length > 0 Then  'do if fields exist
                 QTPFile.WriteLine(vbTab & "CONNECTIONS {")
-                For Each drow As DataRow In gridrows12
+                For Each drow As DataRow In joinrows
                     QTPFile.WriteLine(vbTab & drow(1) & " TO " & drow(2))
                 Next
                 QTPFile.WriteLine(vbTab & "};")
@@ -141,35 +141,35 @@ Partial Public Class Form1
 
         QTPFile.WriteLine("RESPONSE")
         QTPFile.WriteLine("{")
-        Dim qw1, qw1a, qw2, qw2a As String
-        qw1 = "" : qw1a = "" : qw2 = "" : qw2a = ""
+        Dim qverb, qnoun, qlogic, qcondition As String
+        qverb = "" : qnoun = "" : qlogic = "" : qcondition = ""
         For Each gridrow As DataRow In tblQTPEvent.Rows
-            qw1 = gridrow(0) : qw1a = gridrow(1) : qw2 = gridrow(2) : qw2a = gridrow(3)
-            Dim checkifnoun, checkiverb, checkifnounb, checkiverbb As Integer
+            qverb = gridrow(0) : qnoun = gridrow(1) : qlogic = gridrow(2) : qcondition = gridrow(3)
+            Dim checkifnoun, checkifverb, checkifnounb, checkifverbb As Integer
             ' All four counts are taken before either block below edits tblQTPEvent, so the second
             ' block works from counts taken before the first block's replacements.
-            checkiverb = tblQTPEvent.Select("QuillEventVerb = '" & qw1a & "' And QuillEventVerb <> '_' And QuillEventVerb <> '*'").Length
-            checkifnoun = tblQTPEvent.Select("QuillEventNoun = '" & qw1a & "' And QuillEventNoun <> '_' And QuillEventNoun <> '*'").Length
-            checkiverbb = tblQTPEvent.Select("QuillEventVerb = '" & qw1 & "' And QuillEventVerb <> '_' And QuillEventVerb <> '*'").Length
-            checkifnounb = tblQTPEvent.Select("QuillEventNoun = '" & qw1 & "' And QuillEventNoun <> '_' And QuillEventNoun <> '*'").Length
+            checkifverb = tblQTPEvent.Select("QuillEventVerb = '" & qnoun & "' And QuillEventVerb <> '_' And QuillEventVerb <> '*'").Length
+            checkifnoun = tblQTPEvent.Select("QuillEventNoun = '" & qnoun & "' And QuillEventNoun <> '_' And QuillEventNoun <> '*'").Length
+            checkifverbb = tblQTPEvent.Select("QuillEventVerb = '" & qverb & "' And QuillEventVerb <> '_' And QuillEventVerb <> '*'").Length
+            checkifnounb = tblQTPEvent.Select("QuillEventNoun = '" & qverb & "' And QuillEventNoun <> '_' And QuillEventNoun <> '*'").Length
             ' If the verb word is also used as a noun elsewhere, the role with more uses wins. On
             ' a tie the verb role is kept. For example, 3 verb uses and 1 noun use means the 1
             ' noun entry becomes "_".
             If checkifnounb > 0 Then
                 ' The edits are made to tblQTPEvent itself, so later rows, PROCESS, VOCABULARY and
                 ' OBJECT checks all see the replaced words.
-                If checkifnounb > checkiverbb Then
-                    Dim ddd = tblQTPEvent.Select("QuillEventVerb = '" & qw1 & "'")
-                    For Each drow As DataRow In ddd
-                        UpdateLog("Response table: " & drow("QuillEventVerb") & " " & drow("QuillEventNoun") & ": " & Trim(qw2a) & " " & Trim(qw2) & " was replaced by _ " & drow("QuillEventNoun"))
+                If checkifnounb > checkifverbb Then
+                    Dim clashrows = tblQTPEvent.Select("QuillEventVerb = '" & qverb & "'")
+                    For Each drow As DataRow In clashrows
+                        UpdateLog("Response table: " & drow("QuillEventVerb") & " " & drow("QuillEventNoun") & ": " & Trim(qcondition) & " " & Trim(qlogic) & " was replaced by _ " & drow("QuillEventNoun"))
                         drow("QuillEventVerb") = "_"
-                        userwarned = True : InPRespCount += 1 : qw1 = ("_")
+                        userwarned = True : InPRespCount += 1 : qverb = "_"
                     Next
                     tblQTPEvent.AcceptChanges()
                 Else
-                    Dim ddd = tblQTPEvent.Select("QuillEventNoun = '" & qw1 & "'")
-                    For Each drow As DataRow In ddd
-                        UpdateLog("Response table: " & drow("QuillEventVerb") & " " & drow("QuillEventNoun") & ": " & Trim(qw2a) & " " & Trim(qw2) & " was replaced by " & drow("QuillEventVerb") & " " & "_")
+                    Dim clashrows = tblQTPEvent.Select("QuillEventNoun = '" & qverb & "'")
+                    For Each drow As DataRow In clashrows
+                        UpdateLog("Response table: " & drow("QuillEventVerb") & " " & drow("QuillEventNoun") & ": " & Trim(qcondition) & " " & Trim(qlogic) & " was replaced by " & drow("QuillEventVerb") & " " & "_")
                         drow("QuillEventNoun") = "_"
                         userwarned = True : InPRespCount += 1
                     Next
@@ -181,24 +181,24 @@ Partial Public Class Form1
 
             ' The same rule applies to the noun word of this row: if it is also used as a verb,
             ' the less used role is replaced by "_" in every row that has it.
-            If checkiverb > 0 Then
-                If checkifnoun > checkiverb Then
-                    Dim ddd = tblQTPEvent.Select("QuillEventVerb = '" & qw1a & "'")
-                    For Each drow As DataRow In ddd
-                        UpdateLog("Response table: " & drow("QuillEventVerb") & " " & drow("QuillEventNoun") & ": " & Trim(qw2a) & " " & Trim(qw2) & " was replaced by _ " & drow("QuillEventNoun"))
+            If checkifverb > 0 Then
+                If checkifnoun > checkifverb Then
+                    Dim clashrows = tblQTPEvent.Select("QuillEventVerb = '" & qnoun & "'")
+                    For Each drow As DataRow In clashrows
+                        UpdateLog("Response table: " & drow("QuillEventVerb") & " " & drow("QuillEventNoun") & ": " & Trim(qcondition) & " " & Trim(qlogic) & " was replaced by _ " & drow("QuillEventNoun"))
                         drow("QuillEventVerb") = "_"
                         userwarned = True : InPRespCount += 1
                     Next
                     tblQTPEvent.AcceptChanges()
                 Else
-                    Dim ddd = tblQTPEvent.Select("QuillEventNoun = '" & qw1a & "'")
-                    For Each drow As DataRow In ddd
-                        UpdateLog("Response table: " & drow("QuillEventVerb") & " " & drow("QuillEventNoun") & ": " & Trim(qw2a) & " " & Trim(qw2) & " was replaced by " & drow("QuillEventVerb") & " " & "_")
+                    Dim clashrows = tblQTPEvent.Select("QuillEventNoun = '" & qnoun & "'")
+                    For Each drow As DataRow In clashrows
+                        UpdateLog("Response table: " & drow("QuillEventVerb") & " " & drow("QuillEventNoun") & ": " & Trim(qcondition) & " " & Trim(qlogic) & " was replaced by " & drow("QuillEventVerb") & " " & "_")
                         drow("QuillEventNoun") = "_"
                         userwarned = True : InPRespCount += 1
                     Next
                     tblQTPEvent.AcceptChanges()
-                    qw1a = ("_")
+                    qnoun = "_"
                 End If
 
             End If
@@ -206,20 +206,20 @@ Partial Public Class Form1
 
             ' The noun is prefixed before the verb is checked, so the verb's log line already
             ' shows the new noun.
-            If Regex.Match(qw1a, number_alphabet_regex).Success Then
+            If Regex.Match(qnoun, number_alphabet_regex).Success Then
                 ' The word is kept and given a leading letter, e.g. 2ND becomes A2ND.
-                vvv = ("A" & qw1a)
-                UpdateLog("Response table: InPaws rejects alphabetical words that start with numbers, so " & qw1 & " " & vvv & " replaces " & qw1 & " " & qw1a & ".")
-                qw1a = vvv
+                replacement = "A" & qnoun
+                UpdateLog("Response table: InPaws rejects alphabetical words that start with numbers, so " & qverb & " " & replacement & " replaces " & qverb & " " & qnoun & ".")
+                qnoun = replacement
             End If
 
-            If Regex.Match(qw1, number_alphabet_regex).Success Then
-                vvv = ("A" & qw1)
-                UpdateLog("Response table: InPaws rejects alphabetical words that start with numbers, so " & vvv & " " & qw1a & " replaces " & qw1 & " " & qw1a & ".")
-                qw1 = vvv
+            If Regex.Match(qverb, number_alphabet_regex).Success Then
+                replacement = "A" & qverb
+                UpdateLog("Response table: InPaws rejects alphabetical words that start with numbers, so " & replacement & " " & qnoun & " replaces " & qverb & " " & qnoun & ".")
+                qverb = replacement
             End If
 
-            QTPFile.WriteLine(vbTab & qw1 & " " & qw1a & ": " & Trim(qw2a) & " " & Trim(qw2) & ";")
+            QTPFile.WriteLine(vbTab & qverb & " " & qnoun & ": " & Trim(qcondition) & " " & Trim(qlogic) & ";")
 
         Next
 
@@ -230,38 +230,38 @@ Partial Public Class Form1
         QTPFile.WriteLine("{")
         Dim qgridrow() As DataRow = tblQTPStatus.Select("PAWStatus1or2 = 1")
         For Each gridrow As DataRow In qgridrow
-            qw1 = CStr(gridrow.Item(0))
-            qw2a = CStr(gridrow.Item(1))
-            qw2 = CStr(gridrow.Item(2))
+            qverb = CStr(gridrow.Item(0))
+            qnoun = CStr(gridrow.Item(1))
+            qlogic = CStr(gridrow.Item(2))
             ' CStr throws on DBNull, so an empty fourth field is read as an empty string.
             If IsDBNull(gridrow.Item(4)) Then
-                qw1a = ""
+                qcondition = ""
             Else
-                qw1a = CStr(gridrow.Item(4))
+                qcondition = CStr(gridrow.Item(4))
             End If
             ' A verb that no RESPONSE row uses becomes "_". This runs after the RESPONSE edits
             ' above.
-            If tblQTPEvent.Select("QuillEventVerb = '" & qw1 & "'").Length = 0 And qw1 <> "_" And qw1 <> "*" Then
-                If boolverbose Then UpdateLog("Process 1 table: replaced illegal verb " & qw1 & " with placeholder.")
-                qw1 = ("_")
+            If tblQTPEvent.Select("QuillEventVerb = '" & qverb & "'").Length = 0 And qverb <> "_" And qverb <> "*" Then
+                If boolverbose Then UpdateLog("Process 1 table: replaced illegal verb " & qverb & " with placeholder.")
+                qverb = "_"
             End If
             ' A noun that is also a RESPONSE verb becomes "_".
-            If tblQTPEvent.Select("QuillEventVerb = '" & qw2a & "'").Length > 0 And qw2a <> "_" And qw2a <> "*" Then
-                If boolverbose Then UpdateLog("Process 1 table: replaced illegal noun " & qw2a & " with placeholder.")
-                qw2a = ("_")
+            If tblQTPEvent.Select("QuillEventVerb = '" & qnoun & "'").Length > 0 And qnoun <> "_" And qnoun <> "*" Then
+                If boolverbose Then UpdateLog("Process 1 table: replaced illegal noun " & qnoun & " with placeholder.")
+                qnoun = "_"
             End If
 
-            If Regex.Match(qw2a, number_alphabet_regex).Success Then
-                vvv = ("A" & qw2a)
-                UpdateLog("Process 1Response table: InPaws rejects alphabetical words that start with numbers, so " & qw1 & " " & vvv & " replaces " & qw1 & " " & qw2a & ".")
-                qw2a = vvv
+            If Regex.Match(qnoun, number_alphabet_regex).Success Then
+                replacement = "A" & qnoun
+                UpdateLog("Process 1Response table: InPaws rejects alphabetical words that start with numbers, so " & qverb & " " & replacement & " replaces " & qverb & " " & qnoun & ".")
+                qnoun = replacement
             End If
-            If Regex.Match(qw1, number_alphabet_regex).Success Then
-                vvv = ("A" & qw1)
-                UpdateLog("Process 1Response table: InPaws rejects alphabetical words that start with numbers, so " & vvv & " " & qw2a & " replaces " & qw1 & " " & qw2a & ".")
-                qw1 = vvv
+            If Regex.Match(qverb, number_alphabet_regex).Success Then
+                replacement = "A" & qverb
+                UpdateLog("Process 1Response table: InPaws rejects alphabetical words that start with numbers, so " & replacement & " " & qnoun & " replaces " & qverb & " " & qnoun & ".")
+                qverb = replacement
             End If
-            QTPFile.WriteLine(vbTab & qw1 & " " & qw2a & ": " & Trim(qw1a) & " " & Trim(qw2) & ";")
+            QTPFile.WriteLine(vbTab & qverb & " " & qnoun & ": " & Trim(qcondition) & " " & Trim(qlogic) & ";")
         Next
         QTPFile.WriteLine("}")
         QTPFile.WriteLine("")
@@ -270,35 +270,35 @@ Partial Public Class Form1
         QTPFile.WriteLine("{")
         qgridrow = tblQTPStatus.Select("PAWStatus1or2 = 2")
         For Each gridrow As DataRow In qgridrow
-            qw1 = CStr(gridrow.Item(0))
-            qw2a = CStr(gridrow.Item(1))
-            qw2 = CStr(gridrow.Item(2))
+            qverb = CStr(gridrow.Item(0))
+            qnoun = CStr(gridrow.Item(1))
+            qlogic = CStr(gridrow.Item(2))
             If IsDBNull(gridrow.Item(4)) Then
-                qw1a = ""
+                qcondition = ""
             Else
-                qw1a = CStr(gridrow.Item(4))
+                qcondition = CStr(gridrow.Item(4))
             End If
-            If tblQTPEvent.Select("QuillEventVerb = '" & qw1 & "'").Length = 0 And qw1 <> "_" And qw1 <> "*" Then
-                If boolverbose Then UpdateLog("Process 2 table: replaced illegal verb " & qw1 & " with placeholder.")
-                qw1 = ("_")
+            If tblQTPEvent.Select("QuillEventVerb = '" & qverb & "'").Length = 0 And qverb <> "_" And qverb <> "*" Then
+                If boolverbose Then UpdateLog("Process 2 table: replaced illegal verb " & qverb & " with placeholder.")
+                qverb = "_"
             End If
-            If tblQTPEvent.Select("QuillEventVerb = '" & qw2a & "'").Length > 0 And qw2a <> "_" And qw2a <> "*" Then
-                If boolverbose Then UpdateLog("Process 2 table: replaced illegal noun " & qw2a & " with placeholder.")
-                qw2a = ("_")
+            If tblQTPEvent.Select("QuillEventVerb = '" & qnoun & "'").Length > 0 And qnoun <> "_" And qnoun <> "*" Then
+                If boolverbose Then UpdateLog("Process 2 table: replaced illegal noun " & qnoun & " with placeholder.")
+                qnoun = "_"
             End If
 
-            If Regex.Match(qw2a, number_alphabet_regex).Success Then
-                vvv = ("A" & qw2a)
-                UpdateLog("Process 2Response table: InPaws rejects alphabetical words that start with numbers, so " & qw1 & " " & vvv & " replaces " & qw1 & " " & qw2a & ".")
-                qw2a = vvv
+            If Regex.Match(qnoun, number_alphabet_regex).Success Then
+                replacement = "A" & qnoun
+                UpdateLog("Process 2Response table: InPaws rejects alphabetical words that start with numbers, so " & qverb & " " & replacement & " replaces " & qverb & " " & qnoun & ".")
+                qnoun = replacement
             End If
-            If Regex.Match(qw1, number_alphabet_regex).Success Then
-                vvv = ("A" & qw1)
-                UpdateLog("Process 2Response table: InPaws rejects alphabetical words that start with numbers, so " & vvv & " " & qw2a & " replaces " & qw1 & " " & qw2a & ".")
-                qw1 = vvv
+            If Regex.Match(qverb, number_alphabet_regex).Success Then
+                replacement = "A" & qverb
+                UpdateLog("Process 2Response table: InPaws rejects alphabetical words that start with numbers, so " & replacement & " " & qnoun & " replaces " & qverb & " " & qnoun & ".")
+                qverb = replacement
             End If
-            QTPFile.WriteLine(vbTab & qw1 & " " & qw2a & ": " & Trim(qw1a) & " " & Trim(qw2) & ";")
-            UpdateLog("Process 2 table: Moved " & qw1 & " " & qw2a & ": " & Trim(qw1a) & " " & Trim(qw2) & " to Process 2")
+            QTPFile.WriteLine(vbTab & qverb & " " & qnoun & ": " & Trim(qcondition) & " " & Trim(qlogic) & ";")
+            UpdateLog("Process 2 table: Moved " & qverb & " " & qnoun & ": " & Trim(qcondition) & " " & Trim(qlogic) & " to Process 2")
         Next
         QTPFile.WriteLine("}")
         QTPFile.WriteLine("")
@@ -313,12 +313,12 @@ Partial Public Class Form1
         ' must be ordered by number, or a number is written twice. A group such as 12 "LAMP", 12
         ' "TORCH" becomes one NOUN 12 line.
         For Each gridrow As DataRow In _vocabTable.Rows
-            qmessid = CStr(gridrow.Item(0))
-            qmesscont = CStr(gridrow.Item(1))
-            If CDbl(qmessid) = nounnumb Then
-                currentline = currentline & ",""" & qmesscont & """"
+            qwordno = CStr(gridrow.Item(0))
+            qword = CStr(gridrow.Item(1))
+            If CDbl(qwordno) = nounnumb Then
+                currentline = currentline & ",""" & qword & """"
                 ' A group is written as VERB if any of its words is a verb in the RESPONSE table.
-                If tblQTPEvent.Select("QuillEventVerb = '" & qmesscont & "'").Length > 0 Then
+                If tblQTPEvent.Select("QuillEventVerb = '" & qword & "'").Length > 0 Then
                     currentNVverb = "VERB "
                     currentline = currentline.Replace(vbTab & "NOUN ", vbTab & currentNVverb)
                 End If
@@ -329,47 +329,47 @@ Partial Public Class Form1
                     currentline = ""
                     currentNVverb = "NOUN "
                 End If
-                If tblQTPEvent.Select("QuillEventVerb = '" & qmesscont & "'").Length > 0 Then
+                If tblQTPEvent.Select("QuillEventVerb = '" & qword & "'").Length > 0 Then
                     currentNVverb = "VERB "
                 End If
-                currentline = vbTab & currentNVverb & qmessid & ": " & Chr(34) & qmesscont & Chr(34)
-                nounnumb = CInt(qmessid)
+                currentline = vbTab & currentNVverb & qwordno & ": " & Chr(34) & qword & Chr(34)
+                nounnumb = CInt(qwordno)
             End If
 
         Next
         ' The last group is only written here. It is skipped when "_" is its only word.
-        If qmesscont <> "_" Or currentline.Contains(",") Then
+        If qword <> "_" Or currentline.Contains(",") Then
             QTPFile.WriteLine(currentline & ";")
         End If
 
         QTPFile.WriteLine("}")
         QTPFile.WriteLine("")
 
-        Dim obj1, obj2, obj3, obj4 As String
-        obj1 = "" : obj2 = "" : obj3 = "" : obj4 = ""
+        Dim qobjno, qobjloc, qobjdesc, qobjword As String
+        qobjno = "" : qobjloc = "" : qobjdesc = "" : qobjword = ""
         For Each gridrow As DataRow In tblQTPObjects.Rows
-            obj1 = CStr(gridrow.Item(0)) : obj2 = CStr(gridrow.Item(1)) : obj3 = CStr(gridrow.Item(2)) : obj4 = CStr(gridrow.Item(3))
+            qobjno = CStr(gridrow.Item(0)) : qobjloc = CStr(gridrow.Item(1)) : qobjdesc = CStr(gridrow.Item(2)) : qobjword = CStr(gridrow.Item(3))
             ' An object word that is also a RESPONSE verb is dropped to "_". Each object gets "_"
             ' as its second word and weight 1.
-            If tblQTPEvent.Select("QuillEventVerb = '" & obj4 & "' AND QuillEventVerb <> '_' ").Length > 0 Then
-                UpdateLog("Removed " & obj4 & " as an object word because it is also defined as a verb.")
-                obj4 = ("_")
+            If tblQTPEvent.Select("QuillEventVerb = '" & qobjword & "' AND QuillEventVerb <> '_' ").Length > 0 Then
+                UpdateLog("Removed " & qobjword & " as an object word because it is also defined as a verb.")
+                qobjword = "_"
             End If
             ' Any leading digit matches, so every word starting with a number is dropped.
-            If Regex.Match(obj4, "^\d{1,4}").Success Then
-                UpdateLog("Removed " & obj4 & " as an object word because it starts with a number, which causes an InPaws error.")
-                obj4 = ("_")
+            If Regex.Match(qobjword, "^\d{1,4}").Success Then
+                UpdateLog("Removed " & qobjword & " as an object word because it starts with a number, which causes an InPaws error.")
+                qobjword = "_"
             End If
             ' The 9997 to 9999 location codes are written as the compiler's keywords, and any
             ' other value is written as a location number.
-            If obj2 = "9999" Then obj2 = "NOTCREATED"
-            If obj2 = "9998" Then obj2 = "CARRIED"
-            If obj2 = "9997" Then obj2 = "WORN"
-            QTPFile.WriteLine("OBJECT " & obj1)
+            If qobjloc = "9999" Then qobjloc = "NOTCREATED"
+            If qobjloc = "9998" Then qobjloc = "CARRIED"
+            If qobjloc = "9997" Then qobjloc = "WORN"
+            QTPFile.WriteLine("OBJECT " & qobjno)
             QTPFile.WriteLine("{")
-            QTPFile.WriteLine(vbTab & Chr(34) & obj3 & Chr(34) & ";")
-            QTPFile.WriteLine(vbTab & "INITIALLYAT " & obj2 & ";")
-            QTPFile.WriteLine(vbTab & "WORDS " & obj4 & " _;")
+            QTPFile.WriteLine(vbTab & Chr(34) & qobjdesc & Chr(34) & ";")
+            QTPFile.WriteLine(vbTab & "INITIALLYAT " & qobjloc & ";")
+            QTPFile.WriteLine(vbTab & "WORDS " & qobjword & " _;")
             QTPFile.WriteLine(vbTab & "WEIGHT 1;")
             QTPFile.WriteLine("}")
             QTPFile.WriteLine("")
@@ -465,11 +465,11 @@ Partial Public Class Form1
             messflag = True
         End If
         For Each gridrow As DataRow In tblQTPSysMessages.Rows
-            qw1 = CStr(gridrow.Item(0))
-            qw2 = CStr(gridrow.Item(1))
+            qmessid = CStr(gridrow.Item(0))
+            qmesscont = CStr(gridrow.Item(1))
             ' And binds tighter than Or, so this reads (messflag And no < 19) Or Not messflag.
             ' With the flag set, only messages 0 to 18 come from the table.
-            If messflag And CInt(qw1) < 19 Or Not messflag Then QTPFile.WriteLine(vbTab & qw1 & ": " & Chr(34) & qw2 & Chr(34) & ";")
+            If messflag And CInt(qmessid) < 19 Or Not messflag Then QTPFile.WriteLine(vbTab & qmessid & ": " & Chr(34) & qmesscont & Chr(34) & ";")
         Next
         ' When message 30 is "Limit reached", the messages from 19 upward come from the
         ' QTPFixSysMess setting instead of the table.
