@@ -145,7 +145,7 @@ Partial Public Class Form1
             Dim boolConflict As Boolean = False
             Dim strVocabEntry As String
 
-            For Each myDataRow As DataRow In _vocabTable.Rows
+            For Each myDataRow As DataRow In tblQTPVocab.Rows
                 Dim strVocNo As String = myDataRow(0)
                 strVocabEntry = myDataRow(1)
 

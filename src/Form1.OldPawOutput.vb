@@ -356,7 +356,7 @@ Partial Public Class Form1
 
         Dim vocabIsNoun As String = "NOUN "
 
-        For Each masterrow In _vocabTable.Rows
+        For Each masterrow In tblQTPVocab.Rows
             quillednoun = masterrow.Item(0)
             quilledmessage = masterrow.Item(1)
 

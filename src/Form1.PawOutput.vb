@@ -312,7 +312,7 @@ Partial Public Class Form1
         ' Vocabulary rows are grouped by their number, and only neighbouring rows merge. The table
         ' must be ordered by number, or a number is written twice. A group such as 12 "LAMP", 12
         ' "TORCH" becomes one NOUN 12 line.
-        For Each gridrow As DataRow In _vocabTable.Rows
+        For Each gridrow As DataRow In tblQTPVocab.Rows
             qwordno = CStr(gridrow.Item(0))
             qword = CStr(gridrow.Item(1))
             If CDbl(qwordno) = nounnumb Then

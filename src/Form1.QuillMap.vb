@@ -88,11 +88,10 @@ Partial Public Class Form1
     Public Function WriteTempPawOutput() As Boolean
         Dim outfile As System.IO.StreamWriter
         Try
-            Dim strTempPaw As String
+            Dim strToDescription As String
             Dim strPAWDescription As String
             Dim strQuillLocNo As String
             Dim strCompassDir As String
-            Dim strQuillLocTONo As String
             Dim intQuillLocTONo As Integer
 
             Dim strQuillLocNo_now As String = ""
@@ -108,13 +107,12 @@ Partial Public Class Form1
                 strCompassDir = Replace(strCompassDir, "ASCEN", "U")
                 strCompassDir = Replace(strCompassDir, "DESCE", "D")
                 If Not IsDBNull(r("QuillLocTONo")) Then intQuillLocTONo = r("QuillLocTONo")
-                ' Despite its name, strQuillLocTONo holds the description of the room the exits
-                ' leave from; it goes on the header line.
-                strQuillLocTONo = r("RoomDescFull") & ""
+                ' The description of the room the exits leave from goes on the header line.
+                strPAWDescription = r("RoomDescFull") & ""
                 ' Picks up the destination's description for the comment after ";". The last match
                 ' wins, and with no match the value from the previous row is kept.
                 For Each row As DataRow In Me.tblPAWRooms.Select("QuillLocNo = " & intQuillLocTONo)
-                    strTempPaw = row("RoomDescFull") & ""
+                    strToDescription = row("RoomDescFull") & ""
                 Next
 
                 ' A row with no direction writes only a header, for a room with no exits.
@@ -123,13 +121,13 @@ Partial Public Class Form1
                     ' The "e0ac:" prefix puts the location number in the second colon-separated
                     ' field and the description in the third, the split NewQuillMap applies to
                     ' header lines.
-                    outfile.WriteLine("e0ac: Connections from   " & strQuillLocNo & ": ;" & strQuillLocTONo)
+                    outfile.WriteLine("e0ac: Connections from   " & strQuillLocNo & ": ;" & strPAWDescription)
                 ElseIf strCompassDir <> "" And strQuillLocNo <> strQuillLocNo_now Then
                     outfile.WriteLine("")
-                    outfile.WriteLine("e0ac: Connections from   " & strQuillLocNo & ": ;" & strQuillLocTONo)
-                    outfile.WriteLine("      " & strCompassDir & "   to   " & intQuillLocTONo & "           ;" & strTempPaw)
+                    outfile.WriteLine("e0ac: Connections from   " & strQuillLocNo & ": ;" & strPAWDescription)
+                    outfile.WriteLine("      " & strCompassDir & "   to   " & intQuillLocTONo & "           ;" & strToDescription)
                 Else
-                    outfile.WriteLine("      " & strCompassDir & "   to   " & intQuillLocTONo & "           ;" & strTempPaw)
+                    outfile.WriteLine("      " & strCompassDir & "   to   " & intQuillLocTONo & "           ;" & strToDescription)
                 End If
                 strQuillLocNo_now = strQuillLocNo
             Next r

@@ -28,15 +28,15 @@ Partial Public Class Form1
         tblQTPSysMessages.Clear()
         tblQTPObjects.Clear()
         tblQTPStatus.Clear()
-        _vocabTable.Clear()
+        tblQTPVocab.Clear()
         udglist.Clear()
         charset1list.Clear()
         charset2list.Clear()
         'Loop through Lines of the UnQuill File
         Dim i As Integer = 0
         Dim lastjoinline As Integer = 0
-        Dim strvocab As String = ""
-        Dim Second_strvocab As String = ""
+        Dim strActionText As String = ""
+        Dim strConditionText As String = ""
         Dim boolconditions As Boolean = False
         Dim tempword As Integer
         Dim oldword As Integer
@@ -44,10 +44,10 @@ Partial Public Class Form1
         Dim strLocNo As String
 
         Try
-            Using FileStream As StreamReader = New StreamReader(filename)
-                While FileStream.EndOfStream = False
+            Using reader As StreamReader = New StreamReader(filename)
+                While reader.EndOfStream = False
                     Dim line As String
-                    line = FileStream.ReadLine
+                    line = reader.ReadLine
                     line = line.TrimEnd()
                     i = i + 1
                     'Should find a connection description if it exists......
@@ -117,14 +117,14 @@ Partial Public Class Form1
                             line = Split(line, ";", 2, CompareMethod.Text)(0)
                             Dim words() As String = line.Split(New String() {" "}, StringSplitOptions.None)
                             If words.Length > 3 Then
-                                Dim old_word As String = words(1)
-                                Dim new_word As String = words(3)
+                                Dim strDirection As String = words(1)
+                                Dim strToLocNo As String = words(3)
                                 Dim newRow As DataRow = tblQTPJoins.NewRow
                                 ' Connections are attached to the location most recently read into
                                 ' strLocNo.
                                 newRow.Item(0) = strLocNo
-                                newRow.Item(1) = old_word
-                                newRow.Item(2) = new_word
+                                newRow.Item(1) = strDirection
+                                newRow.Item(2) = strToLocNo
                                 tblQTPJoins.Rows.Add(newRow)
                                 'Save line number to prevent imposter strings in message triggering the empty line condition, resulting in a valid connection failing to join. 
                                 lastjoinline = i
@@ -159,20 +159,20 @@ Partial Public Class Form1
                             End If
                         End If
 
-                        Dim newRow As DataRow = _vocabTable.NewRow
+                        Dim newRow As DataRow = tblQTPVocab.NewRow
                         ' Stored numbers are offset by 2, so a word moved into slot 31 is written
                         ' and logged as 33.
                         newRow.Item(0) = newword + 2
                         newRow.Item(1) = strvocabulary
                         oldword = newword
-                        _vocabTable.Rows.Add(newRow)
+                        tblQTPVocab.Rows.Add(newRow)
                         'InPaws does not correctly parse vocabulary words which have a number followed by text. This code adds a synonym with the A prefix.
                         If System.Text.RegularExpressions.Regex.Match(strvocabulary, number_alphabet_regex).Success = True And boolConvertAdventuron = False Then
                             Dim strtempWord As String = "A" & strvocabulary
-                            newRow = _vocabTable.NewRow
+                            newRow = tblQTPVocab.NewRow
                             newRow.Item(0) = newword + 2
                             newRow.Item(1) = strtempWord
-                            _vocabTable.Rows.Add(newRow)
+                            tblQTPVocab.Rows.Add(newRow)
                             UpdateLog("Inserted " & strtempWord & " as a synonym of " & strvocabulary & ". (InPaws has issues with vocabulary words that start with a number and contain text.)")
                         End If
 
@@ -182,7 +182,7 @@ Partial Public Class Form1
                         ' The number is the third space-separated token with its colon removed.
                         ' The message text must be the single line that follows.
                         Dim strMessageNo As String = Trim(Replace(words(2), ":", ""))
-                        line = FileStream.ReadLine
+                        line = reader.ReadLine
                         line = line.TrimEnd()
                         Dim strMessage As String
                         If chkControlCode.Checked = True Then
@@ -199,7 +199,7 @@ Partial Public Class Form1
                     ElseIf line.Contains(": System message ") Then
                         Dim words() As String = line.Split(New String() {" "}, StringSplitOptions.None)
                         Dim strMessageNo As String = Trim(Replace(words(3), ":", ""))
-                        line = FileStream.ReadLine
+                        line = reader.ReadLine
                         line = line.TrimEnd()
                         Dim strSysMessage As String
                         If chkControlCode.Checked = True Then
@@ -253,10 +253,10 @@ Partial Public Class Form1
                         Dim verb As String = Trim(words(1))
                         Dim noun As String = Trim(words(2))
                         Dim strKeyword As String = Trim(words(3))
-                        Dim strvocabpart As String
-                        Dim Second_strvocabpart As String
-                        strvocab = ""
-                        Second_strvocab = ""
+                        Dim strActionPart As String
+                        Dim strConditionPart As String
+                        strActionText = ""
+                        strConditionText = ""
                         ' This loop consumes a whole table in one pass instead of returning to the
                         ' outer loop. Each later "Conditions:" line, or the Status table header,
                         ' closes the entry gathered so far. The first pass, while boolconditions
@@ -265,14 +265,13 @@ Partial Public Class Form1
                         ' dump that ends before either marker makes ReadLine return Nothing, and
                         ' the parse fails.
                         While line.Contains("Process [Status] table") = False
-                            line = FileStream.ReadLine
+                            line = reader.ReadLine
                             line = line.TrimEnd()
                             If line.Contains("Actions:") Then
                                 strKeyword = "Actions"
                             End If
-                            ' This flushes the previous entry. strvocab holds the action text and
-                            ' Second_strvocab the condition text. Only the Status row gets a
-                            ' process number, and it is taken from the actions.
+                            ' This flushes the previous entry. Only the Status row gets a process
+                            ' number, and it is taken from the actions.
                             If line.Contains("Conditions:") Or line.Contains("Process [Status] table") Then
 
                                 strKeyword = "Conditions:"
@@ -281,26 +280,26 @@ Partial Public Class Form1
                                     Dim newRow As DataRow = tblQTPStatus.NewRow
                                     newRow.Item(0) = verb
                                     newRow.Item(1) = noun
-                                    newRow.Item(2) = PatchLogic(strvocab, verb, noun, "STATUS")
-                                    newRow.Item(3) = Process1or2(strvocab)
-                                    newRow.Item(4) = PatchLogic(Second_strvocab, verb, noun, "STATUS")
+                                    newRow.Item(2) = PatchLogic(strActionText, verb, noun, "STATUS")
+                                    newRow.Item(3) = Process1or2(strActionText)
+                                    newRow.Item(4) = PatchLogic(strConditionText, verb, noun, "STATUS")
                                     tblQTPStatus.Rows.Add(newRow)
                                 Else
                                     Dim newRow As DataRow = tblQTPEvent.NewRow
                                     newRow.Item(0) = verb
                                     newRow.Item(1) = noun
-                                    newRow.Item(2) = PatchLogic(strvocab, verb, noun, "EVENT")
-                                    newRow.Item(3) = PatchLogic(Second_strvocab, verb, noun, "EVENT")
+                                    newRow.Item(2) = PatchLogic(strActionText, verb, noun, "EVENT")
+                                    newRow.Item(3) = PatchLogic(strConditionText, verb, noun, "EVENT")
                                     tblQTPEvent.Rows.Add(newRow)
                                 End If
-                                strvocab = ""
-                                strvocabpart = ""
-                                Second_strvocab = ""
-                                Second_strvocabpart = ""
+                                strActionText = ""
+                                strActionPart = ""
+                                strConditionText = ""
+                                strConditionPart = ""
                                 line = Regex.Replace(line, " {2,}", " ")
-                                Dim Second_words() As String = line.Split(New String() {" "}, StringSplitOptions.None)
-                                verb = Trim(Second_words(1))
-                                noun = Trim(Second_words(2))
+                                Dim headerwords() As String = line.Split(New String() {" "}, StringSplitOptions.None)
+                                verb = Trim(headerwords(1))
+                                noun = Trim(headerwords(2))
 
                             End If
                             Dim strConditions() As String = line.Split(New String() {";"}, StringSplitOptions.None)
@@ -309,9 +308,9 @@ Partial Public Class Form1
                                 Dim newRow As DataRow = tblQTPStatus.NewRow
                                 newRow.Item(0) = verb
                                 newRow.Item(1) = noun
-                                newRow.Item(2) = PatchLogic(strvocab, verb, noun, "STATUS")
-                                newRow.Item(3) = Process1or2(strvocab)
-                                newRow.Item(4) = PatchLogic(Second_strvocab, verb, noun, "STATUS")
+                                newRow.Item(2) = PatchLogic(strActionText, verb, noun, "STATUS")
+                                newRow.Item(3) = Process1or2(strActionText)
+                                newRow.Item(4) = PatchLogic(strConditionText, verb, noun, "STATUS")
                                 tblQTPStatus.Rows.Add(newRow)
                                 Exit While
                             ElseIf Trim(strConditions(0)) <> "" And Trim(strConditions(0)) <> "Actions:" And Not strConditions(0).Contains("Conditions:") Then
@@ -322,11 +321,11 @@ Partial Public Class Form1
                                 ' and the next header switches it back.
                                 Dim strKey() As String = strConditions(0).Split(New String() {":"}, StringSplitOptions.None)
                                 If strKeyword = "Conditions:" Then
-                                    Second_strvocabpart = Regex.Replace(strKey(1), " {2,}", " ")
-                                    Second_strvocab = Second_strvocab & Second_strvocabpart
+                                    strConditionPart = Regex.Replace(strKey(1), " {2,}", " ")
+                                    strConditionText = strConditionText & strConditionPart
                                 Else
-                                    strvocabpart = Regex.Replace(strKey(1), " {2,}", " ")
-                                    strvocab = strvocab & strvocabpart
+                                    strActionPart = Regex.Replace(strKey(1), " {2,}", " ")
+                                    strActionText = strActionText & strActionPart
                                 End If
                             End If
                         End While
@@ -342,21 +341,21 @@ Partial Public Class Form1
                         Do
                             line = Regex.Replace(line, " {2,}", " ")
                             Dim words() As String = line.Split(New String() {" "}, StringSplitOptions.None)
-                            Dim Second_strObjectLoc As Integer
+                            Dim intObjectLoc As Integer
                             If words.Length = 7 Then
-                                Second_strObjectLoc = 9999
+                                intObjectLoc = 9999
                             ElseIf words.Length = 6 Then
                                 If words(5) = "carried." Then
-                                    Second_strObjectLoc = 9998
+                                    intObjectLoc = 9998
                                 Else
-                                    Second_strObjectLoc = 9997
+                                    intObjectLoc = 9997
                                 End If
                             ElseIf words.Length = 8 Then
-                                Second_strObjectLoc = Replace(words(7), ".", "")
+                                intObjectLoc = Replace(words(7), ".", "")
                             End If
 
                             Dim strObjectNo As String = Trim(words(2))
-                            line = FileStream.ReadLine
+                            line = reader.ReadLine
                             line = line.TrimEnd()
 
                             ' This strips a fixed padding run of 44 spaces before ";" from the
@@ -373,7 +372,7 @@ Partial Public Class Form1
                             If line.Contains("is initially") = False Then
                                 Dim newRow As DataRow = tblQTPObjects.NewRow
                                 newRow.Item(0) = strObjectNo
-                                newRow.Item(1) = Second_strObjectLoc
+                                newRow.Item(1) = intObjectLoc
                                 newRow.Item(2) = strObjectDesc
                                 newRow.Item(3) = "_"
                                 tblQTPObjects.Rows.Add(newRow)
@@ -382,9 +381,9 @@ Partial Public Class Form1
                     ElseIf line.StartsWith("static char") Then
                         line = Regex.Replace(line, " {2,}", " ")
                         Dim words() As String = line.Split(New String() {" "}, StringSplitOptions.None)
-                        Dim castagegrapwhicname = Trim(words(2))
+                        Dim castagegraphicname = Trim(words(2))
                         While line.EndsWith("};") = False
-                            line = FileStream.ReadLine
+                            line = reader.ReadLine
                             line = line.TrimEnd()
                             Dim bytesarray() As String = line.Split(New String() {","}, StringSplitOptions.None)
                             For p = 0 To bytesarray.Length - 1
@@ -395,15 +394,15 @@ Partial Public Class Form1
                                     Dim castagegraphicbin As String = HexToBin(castagegraphichex)
                                     Dim castagegraphicreversed As String = ReverseBin(castagegraphicbin)
                                     Dim castagegraphicdec As Integer = ToDecimal(castagegraphicreversed)
-                                    If castagegrapwhicname.StartsWith("udg") Then
+                                    If castagegraphicname.StartsWith("udg") Then
                                         udglist.Add(castagegraphicdec)
                                         udgCount = udgCount + 1
-                                    ElseIf castagegrapwhicname.StartsWith("font") Then
+                                    ElseIf castagegraphicname.StartsWith("font") Then
                                         Dim charsetnumber As Integer
                                         ' A digit right after "font" gives the charset number. Any
                                         ' other name, such as "font_", counts as charset 1.
-                                        If IsNumeric(castagegrapwhicname.Substring(4, 1)) Then
-                                            charsetnumber = castagegrapwhicname.Substring(4, 1)
+                                        If IsNumeric(castagegraphicname.Substring(4, 1)) Then
+                                            charsetnumber = castagegraphicname.Substring(4, 1)
                                         Else
                                             charsetnumber = 1
                                         End If
@@ -427,7 +426,7 @@ Partial Public Class Form1
                         Dim listarraytracker As Integer = 0
 
                         'Fill UDG array 
-                        If castagegrapwhicname.StartsWith("udg") Then
+                        If castagegraphicname.StartsWith("udg") Then
 
                             ' The UDG bytes arrive as 8 blocks of 21, one block per pixel row, and
                             ' are transposed to 21 characters of 8 rows each. For example, row 2
@@ -454,7 +453,7 @@ Partial Public Class Form1
 
                         End If
                         'Fill charset1 array
-                        If castagegrapwhicname.StartsWith("font" & CStr(charset1pagecount)) Or castagegrapwhicname.StartsWith("font_") Then
+                        If castagegraphicname.StartsWith("font" & CStr(charset1pagecount)) Or castagegraphicname.StartsWith("font_") Then
                             ' This is the same transposition for a 96-character font: 8 blocks of
                             ' 96 become 96 characters of 8 rows, 768 bytes in all. Row 1 of
                             ' character 10 moves from input byte 1*96+10 = 106 to output byte
@@ -475,7 +474,7 @@ Partial Public Class Form1
                             Next
                         End If
                         'Fill charset2 array
-                        If castagegrapwhicname.StartsWith("font" & CStr(charset2pagecount)) Then
+                        If castagegraphicname.StartsWith("font" & CStr(charset2pagecount)) Then
                             For n = 0 To 7
                                 For m = 0 To 95
                                     charset2Array(m, n) = charset2list(listarraytracker)
@@ -492,7 +491,7 @@ Partial Public Class Form1
                             Next
                         End If
                         'Add any remaining shade data to the udglist object
-                        If castagegrapwhicname.StartsWith("udg") Then
+                        If castagegraphicname.StartsWith("udg") Then
                             While udgCount <> 168
                                 udglist.Add(255)
                                 udgCount = udgCount + 1

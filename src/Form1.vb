@@ -31,7 +31,7 @@ Partial Public Class Form1
     Private tblJoins As New DataTable("myJoins")
     Private tblQTPLocations As New DataTable("mytblQTPLocations")
     Private tblQTPJoins As New DataTable("mytblQTPJoins")
-    Private _vocabTable As New DataTable("mytblQTPVocab")
+    Private tblQTPVocab As New DataTable("mytblQTPVocab")
     Private tblQTPMessages As New DataTable("mytblQTPMessages")
     Private tblQTPSysMessages As New DataTable("mytblQTPSysMessages")
     Private tblQTPEvent As New DataTable("mytblQTPEvent")
@@ -185,8 +185,8 @@ Partial Public Class Form1
         tblQTPJoins.Columns.Add("CompassDirection", GetType(String))
         tblQTPJoins.Columns.Add("QuillLocTONo", GetType(Integer))
 
-        _vocabTable.Columns.Add("QuillWordNo", GetType(Integer))
-        _vocabTable.Columns.Add("QuillWordDesc", GetType(String))
+        tblQTPVocab.Columns.Add("QuillWordNo", GetType(Integer))
+        tblQTPVocab.Columns.Add("QuillWordDesc", GetType(String))
 
         tblQTPMessages.Columns.Add("QuillMessageNo", GetType(Integer))
         tblQTPMessages.Columns.Add("QuillMessageDesc", GetType(String))
