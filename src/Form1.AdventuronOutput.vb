@@ -404,8 +404,8 @@ Partial Public Class Form1
 
             Dim strMatchColumnOne As String = ""
             Dim strMatchColumnTwo As String = ""
-            Dim strMatchConditions As String = ""
-            Dim strMatchResponses As String = ""
+            Dim strMatchLogic As String = ""
+            Dim strMatchCondition As String = ""
 
 
             '*** NOUN * loop here
@@ -413,15 +413,15 @@ Partial Public Class Form1
 
                 strMatchColumnOne = myDataRow(0)
                 strMatchColumnTwo = myDataRow(1)
-                strMatchConditions = myDataRow(2)
-                strMatchResponses = myDataRow(3)
+                strMatchLogic = myDataRow(2)
+                strMatchCondition = myDataRow(3)
 
-                SWlog.WriteLine(vbTab & "##" & strMatchColumnOne & " " & strMatchColumnTwo & ": " & Trim(strMatchResponses) & " " & Trim(strMatchConditions) & ";##")
+                SWlog.WriteLine(vbTab & "##" & strMatchColumnOne & " " & strMatchColumnTwo & ": " & Trim(strMatchCondition) & " " & Trim(strMatchLogic) & ";##")
                 SWlog.WriteLine(vbTab & ": match " & Chr(34) & strMatchColumnOne.ToLower & " " & strMatchColumnTwo.ToLower & Chr(34) & " {")
-                SWlog.WriteLine(AdventuronCondition(SWlog, Trim((strMatchResponses))))
-                SWlog.WriteLine(AdventuronLogic(SWlog, Trim(strMatchConditions)))
+                SWlog.WriteLine(AdventuronCondition(SWlog, Trim((strMatchCondition))))
+                SWlog.WriteLine(AdventuronLogic(SWlog, Trim(strMatchLogic)))
                 ' The inner brace is closed only when the response text is non-empty.
-                If strMatchResponses <> "" Then
+                If strMatchCondition <> "" Then
                     SWlog.WriteLine(vbTab & vbTab & "}")
                 End If
                 SWlog.WriteLine(vbTab & "}")
@@ -438,14 +438,14 @@ Partial Public Class Form1
 
                 strMatchColumnOne = myDataRow(0)
                 strMatchColumnTwo = myDataRow(1)
-                strMatchConditions = myDataRow(2)
-                strMatchResponses = myDataRow(3)
+                strMatchLogic = myDataRow(2)
+                strMatchCondition = myDataRow(3)
 
-                SWlog.WriteLine(vbTab & "##" & strMatchColumnOne & " " & strMatchColumnTwo & ": " & Trim(strMatchResponses) & " " & Trim(strMatchConditions) & ";##")
+                SWlog.WriteLine(vbTab & "##" & strMatchColumnOne & " " & strMatchColumnTwo & ": " & Trim(strMatchCondition) & " " & Trim(strMatchLogic) & ";##")
                 SWlog.WriteLine(vbTab & ": match " & Chr(34) & strMatchColumnOne.ToLower & " " & strMatchColumnTwo.ToLower & Chr(34) & " {")
-                SWlog.WriteLine(AdventuronCondition(SWlog, Trim(strMatchResponses)))
-                SWlog.WriteLine(AdventuronLogic(SWlog, Trim(strMatchConditions)))
-                If strMatchResponses <> "" Then
+                SWlog.WriteLine(AdventuronCondition(SWlog, Trim(strMatchCondition)))
+                SWlog.WriteLine(AdventuronLogic(SWlog, Trim(strMatchLogic)))
+                If strMatchCondition <> "" Then
                     SWlog.WriteLine(vbTab & vbTab & "}")
                 End If
                 SWlog.WriteLine(vbTab & "}")
@@ -510,19 +510,19 @@ Partial Public Class Form1
 
                 strMatchColumnOne = myDataRow(0)
                 strMatchColumnTwo = myDataRow(1)
-                strMatchConditions = myDataRow(2)
+                strMatchLogic = myDataRow(2)
                 ' The response column of a status row may be DBNull, which is read here as empty
                 ' text.
                 If IsDBNull(myDataRow(4)) Then
-                    strMatchResponses = ""
+                    strMatchCondition = ""
                 Else
-                    strMatchResponses = myDataRow(4)
+                    strMatchCondition = myDataRow(4)
                 End If
 
-                SWlog.WriteLine(vbTab & "##" & strMatchResponses & " " & strMatchConditions & "##")
-                SWlog.WriteLine(AdventuronCondition(SWlog, Trim(strMatchResponses)))
-                SWlog.WriteLine(AdventuronLogic(SWlog, Trim(strMatchConditions)))
-                If strMatchResponses <> "" Then
+                SWlog.WriteLine(vbTab & "##" & strMatchCondition & " " & strMatchLogic & "##")
+                SWlog.WriteLine(AdventuronCondition(SWlog, Trim(strMatchCondition)))
+                SWlog.WriteLine(AdventuronLogic(SWlog, Trim(strMatchLogic)))
+                If strMatchCondition <> "" Then
                     SWlog.WriteLine(vbTab & vbTab & "}")
                 End If
                 For x As Integer = 1 To nestif
@@ -549,11 +549,11 @@ Partial Public Class Form1
             txtOutput.Text = strFileName
         End If
 
-        Dim strOutSetting As MsgBoxStyle
+        Dim msgStyle As MsgBoxStyle
 
-        strOutSetting = MsgBoxStyle.Information
+        msgStyle = MsgBoxStyle.Information
         If boolVerbNounConflict = True Then
-            strOutSetting = MsgBoxStyle.Exclamation
+            msgStyle = MsgBoxStyle.Exclamation
             strMessageOut = My.Application.Info.Title & " had to change " & intEventChangeCount & " entries in the EVENT table which contained entries used as nouns that are also used as verbs." & vbNewLine & vbNewLine & "Please review the output log and correct any issues in the RESPONSE table in PAWS." & vbNewLine & vbNewLine
         End If
 
@@ -568,7 +568,7 @@ Partial Public Class Form1
         End If
         strMessageOut = strMessageOut & "Saved final output to: " & vbNewLine & vbNewLine & strFileName
 
-        MsgBox(strMessageOut, strOutSetting, My.Application.Info.Title)
+        MsgBox(strMessageOut, msgStyle, My.Application.Info.Title)
 
         Dim intLocs As Integer = tblQTPLocations.Rows.Count
         Dim intMessages As Integer = tblQTPMessages.Rows.Count

@@ -9,7 +9,7 @@ Partial Public Class Form1
     Public Sub PopulateGrid(filename As String)
         Dim boolWrongVersion As Boolean = False
         Dim strSubtitle As String = ""
-        Dim currentlocationnumber, intConnectionNo, intIndex, boolSkipLine As Integer
+        Dim currentlocationnumber, intConnectionNo, intIndex, intLastExitLine As Integer
         Dim strLine, strLocationdescription, strLocationdescriptionfull, prevlocationno, direction, tolocno As String
         Dim datarow As DataRow
         'Clear table datagrid view data source to avoid updates as load grid
@@ -21,7 +21,7 @@ Partial Public Class Form1
         maxx = 100
         maxy = 100
         intIndex = 0
-        boolSkipLine = 0
+        intLastExitLine = 0
         'If general options not initialised...initailise with defaults
         If IsNumeric(txtmapinterval.Text) Then
             mapinterval = CInt(txtmapinterval.Text)
@@ -197,12 +197,12 @@ Partial Public Class Form1
                                 End If
                                 ' Remembers the line of the last exit, so only a blank line
                                 ' directly after an exit ends a page.
-                                boolSkipLine = intIndex
+                                intLastExitLine = intIndex
                             End If
                         End If
 
                         'Check for a blank line as the end of pages
-                    ElseIf strLine = "" And intIndex - 1 = boolSkipLine Then
+                    ElseIf strLine = "" And intIndex - 1 = intLastExitLine Then
                         If startx > maxx Then maxx = startx
                         If starty > maxy Then maxy = starty
 

@@ -18,8 +18,8 @@ Partial Public Class Form1
         Dim masterrow As DataRow
 
         'local variables for processing after the tables are copied out
-        Dim quillednoun, quilledverb, quilledverbname, quilledmessage, carried, carrieddesc As String
-        Dim quillID, quillstatus As String
+        Dim quillednumber, quilledverb, quillednoun, quilledmessage, quilledlogic, quilledcondition As String
+        Dim quilleddesc, quilledword As String
 
 
         Dim qtpfile As StreamWriter
@@ -69,11 +69,11 @@ Partial Public Class Form1
         End If
 
         For Each masterrow In tblQTPLocations.Rows
-            quillednoun = masterrow.Item("QuillLocNo")
+            quillednumber = masterrow.Item("QuillLocNo")
             quilledmessage = masterrow.Item("RoomDescFull") & ""
 
             qtpfile.WriteLine("")
-            qtpfile.WriteLine("LOCATION " & quillednoun)
+            qtpfile.WriteLine("LOCATION " & quillednumber)
             qtpfile.WriteLine("{")
             ' Limits above 100 are capped, so 100 or more blanks every row, and zero or a negative
             ' value blanks none.
@@ -88,7 +88,7 @@ Partial Public Class Form1
                 ' sorted longest first.
                 If (rownum / tblQTPLocations.Rows.Count) * 100 < intmaxlen Then
                     qtpfile.WriteLine(vbTab & """" & """" & ";")
-                    UpdateLog("Location:  " & quillednoun & " - " & quilledmessage & " was updated to: {EMPTY}")
+                    UpdateLog("Location:  " & quillednumber & " - " & quilledmessage & " was updated to: {EMPTY}")
                     countLocations = countLocations + 1
                 Else
                     qtpfile.WriteLine(vbTab & """" & quilledmessage & """" & ";")
@@ -99,7 +99,7 @@ Partial Public Class Form1
                 ' logged and counted.
                 qtpfile.WriteLine(vbTab & """" & Trunco(quilledmessage, False) & """" & ";")
                 If Not Trunco(quilledmessage, False) = quilledmessage And booltruncateLocations Then
-                    UpdateLog("Location:  " & quillednoun & " - " & quilledmessage & " was updated to: " & Trunco(quilledmessage, False))
+                    UpdateLog("Location:  " & quillednumber & " - " & quilledmessage & " was updated to: " & Trunco(quilledmessage, False))
                     countLocations = countLocations + 1
                 End If
             Else
@@ -109,7 +109,7 @@ Partial Public Class Form1
 
             Dim qtpjoins As DataRow()
             ' Each connection row gives the direction in column 1 and the destination in column 2.
-            qtpjoins = tblQTPJoins.Select("QuillLocNo = '" & quillednoun & "'")
+            qtpjoins = tblQTPJoins.Select("QuillLocNo = '" & quillednumber & "'")
             If qtpjoins.Length > 0 Then
                 qtpfile.WriteLine(vbTab & "CONNECTIONS {")
                 For Each r In qtpjoins
@@ -135,7 +135,7 @@ Partial Public Class Form1
         qtpfile.WriteLine("{")
         For Each masterrow In tblQTPMessages.Rows
 
-            quillednoun = masterrow.Item(0) 'number
+            quillednumber = masterrow.Item(0) 'number
             quilledmessage = masterrow.Item(1) 'message
 
             If chkTopPercent.Checked And IsNumeric(txtMaxLen.Text) And booltruncateMessages Then
@@ -151,24 +151,24 @@ Partial Public Class Form1
                 If (rownum / tblQTPMessages.Rows.Count) * 100 < intmaxlen Then
                     ' A blanked message is written as a single space, while a blanked location is
                     ' written as an empty string.
-                    qtpfile.WriteLine(vbTab & quillednoun & ": """ & " " & """" & ";")
-                    UpdateLog("Messages:  " & quillednoun & " - " & quilledmessage & " was updated to: {EMPTY}")
+                    qtpfile.WriteLine(vbTab & quillednumber & ": """ & " " & """" & ";")
+                    UpdateLog("Messages:  " & quillednumber & " - " & quilledmessage & " was updated to: {EMPTY}")
                     countMessages = countMessages + 1
                     ' Only blanked rows move the counter forward.
                     rownum = rownum + 1
                 Else
-                    qtpfile.WriteLine(vbTab & quillednoun & ": """ & quilledmessage & """" & ";")
+                    qtpfile.WriteLine(vbTab & quillednumber & ": """ & quilledmessage & """" & ";")
                 End If
             ElseIf Not chkTopPercent.Checked And IsNumeric(txtMaxLen.Text) And booltruncateMessages Then
 
-                qtpfile.WriteLine(vbTab & quillednoun & ": """ & Trunco(quilledmessage, False) & """" & ";")
+                qtpfile.WriteLine(vbTab & quillednumber & ": """ & Trunco(quilledmessage, False) & """" & ";")
 
                 If Not Trunco(quilledmessage, False) = quilledmessage And booltruncateMessages Then
-                    UpdateLog("Messages:  " & quillednoun & " - " & quilledmessage & " was updated to: " & Trunco(quilledmessage, False))
+                    UpdateLog("Messages:  " & quillednumber & " - " & quilledmessage & " was updated to: " & Trunco(quilledmessage, False))
                     countMessages = countMessages + 1
                 End If
             Else
-                qtpfile.WriteLine(vbTab & quillednoun & ": """ & quilledmessage & """" & ";")
+                qtpfile.WriteLine(vbTab & quillednumber & ": """ & quilledmessage & """" & ";")
             End If
 
         Next
@@ -180,15 +180,15 @@ Partial Public Class Form1
         qtpfile.WriteLine("RESPONSE")
         qtpfile.WriteLine("{")
         quilledverb = ""
-        quilledverbname = ""
-        carried = ""
-        carrieddesc = ""
+        quillednoun = ""
+        quilledlogic = ""
+        quilledcondition = ""
 
         For Each masterrow In tblQTPEvent.Rows
             quilledverb = masterrow.Item(0)
-            quilledverbname = masterrow.Item(1)
-            carried = masterrow.Item(2)
-            carrieddesc = masterrow.Item(3)
+            quillednoun = masterrow.Item(1)
+            quilledlogic = masterrow.Item(2)
+            quilledcondition = masterrow.Item(3)
 
 
             'If a noun is also used as a verb, replace it with _ or the InPaws compiler will crash
@@ -199,20 +199,20 @@ Partial Public Class Form1
                 ' every verb use is rewritten to "_" in the table itself, which later rows, both
                 ' process tables and the vocabulary then see. Otherwise only this entry's noun
                 ' becomes "_". The "_" and "*" words are never treated as clashes.
-                If row.Item(0) = quilledverbname And Not quilledverbname = "_" And Not quilledverbname = "*" Then
+                If row.Item(0) = quillednoun And Not quillednoun = "_" And Not quillednoun = "*" Then
                     ' These counts decide which side gives way. A tie counts as "verb wins", so
                     ' the noun is replaced.
-                    Dim nounasverbcount As Integer = tblQTPEvent.Select("QuillEventVerb = '" & quilledverbname & "'").Length
-                    Dim verbasnouncount As Integer = tblQTPEvent.Select("QuillEventNoun = '" & quilledverbname & "'").Length
+                    Dim nounasverbcount As Integer = tblQTPEvent.Select("QuillEventVerb = '" & quillednoun & "'").Length
+                    Dim verbasnouncount As Integer = tblQTPEvent.Select("QuillEventNoun = '" & quillednoun & "'").Length
                     If verbasnouncount > nounasverbcount Then
-                        For Each r In tblQTPEvent.Select("QuillEventVerb = '" & quilledverbname & "'")
+                        For Each r In tblQTPEvent.Select("QuillEventVerb = '" & quillednoun & "'")
                             r.Item("QuillEventVerb") = "_"
                         Next
                         tblQTPEvent.AcceptChanges()
-                        UpdateLog("Response table: " & quilledverb & " " & quilledverbname & ": " & Trim(carrieddesc) & " " & Trim(carried) & " was replaced by _ " & quilledverbname)
+                        UpdateLog("Response table: " & quilledverb & " " & quillednoun & ": " & Trim(quilledcondition) & " " & Trim(quilledlogic) & " was replaced by _ " & quillednoun)
                     Else
-                        UpdateLog("Response table: " & quilledverb & " " & quilledverbname & ": " & Trim(carrieddesc) & " " & Trim(carried) & " was replaced by " & quilledverb & " _")
-                        quilledverbname = "_"
+                        UpdateLog("Response table: " & quilledverb & " " & quillednoun & ": " & Trim(quilledcondition) & " " & Trim(quilledlogic) & " was replaced by " & quilledverb & " _")
+                        quillednoun = "_"
                     End If
 
                     PawIsBroken = True
@@ -222,19 +222,19 @@ Partial Public Class Form1
 
             'If a word starts with a number, replace it with an "A" to avoid an InPaws error
 
-            If Regex.Match(quilledverbname, number_alphabet_regex).Success Then
-                Dim replacement As String = "A" & quilledverbname
-                UpdateLog("Response table: InPaws rejects alphabetical words that start with numbers, so " & quilledverb & " " & replacement & " replaces " & quilledverb & " " & quilledverbname & ".")
-                quilledverbname = replacement
+            If Regex.Match(quillednoun, number_alphabet_regex).Success Then
+                Dim replacement As String = "A" & quillednoun
+                UpdateLog("Response table: InPaws rejects alphabetical words that start with numbers, so " & quilledverb & " " & replacement & " replaces " & quilledverb & " " & quillednoun & ".")
+                quillednoun = replacement
             End If
 
             If Regex.Match(quilledverb, number_alphabet_regex).Success Then
                 Dim replacement As String = "A" & quilledverb
-                UpdateLog("Response table: InPaws rejects alphabetical words that start with numbers, so " & replacement & " " & quilledverbname & " replaces " & quilledverb & " " & quilledverbname & ".")
+                UpdateLog("Response table: InPaws rejects alphabetical words that start with numbers, so " & replacement & " " & quillednoun & " replaces " & quilledverb & " " & quillednoun & ".")
                 quilledverb = replacement
             End If
 
-            qtpfile.WriteLine(vbTab & quilledverb & " " & quilledverbname & ": " & Trim(carrieddesc) & " " & Trim(carried) & ";")
+            qtpfile.WriteLine(vbTab & quilledverb & " " & quillednoun & ": " & Trim(quilledcondition) & " " & Trim(quilledlogic) & ";")
         Next
 
         qtpfile.WriteLine("}")
@@ -247,13 +247,13 @@ Partial Public Class Form1
         qtpfile.WriteLine("{")
         For Each r In tblQTPStatus.Select("PAWStatus1or2 = 1")
             quilledverb = r.Item(0)
-            quilledverbname = r.Item(1)
-            carried = r.Item(2)
+            quillednoun = r.Item(1)
+            quilledlogic = r.Item(2)
             ' Column 4 may be null, and it is then written as empty text.
             If IsDBNull(r.Item(4)) Then
-                carrieddesc = ""
+                quilledcondition = ""
             Else
-                carrieddesc = r.Item(4)
+                quilledcondition = r.Item(4)
             End If
 
             'check if verb is an illegal verb and if the _ placeholder is not defined in the table
@@ -265,30 +265,30 @@ Partial Public Class Form1
                 quilledverb = "_"
             End If
             'check for illegal nouns
-            If tblQTPEvent.Select("QuillEventVerb = '" & quilledverbname & "'").Length > 0 And Not quilledverbname = "_" And Not quilledverbname = "*" Then
+            If tblQTPEvent.Select("QuillEventVerb = '" & quillednoun & "'").Length > 0 And Not quillednoun = "_" And Not quillednoun = "*" Then
                 If boolverbose Then
-                    UpdateLog("Process 1 table: replaced illegal noun " & quilledverbname & " with placeholder.")
+                    UpdateLog("Process 1 table: replaced illegal noun " & quillednoun & " with placeholder.")
                 End If
-                quilledverbname = "_"
+                quillednoun = "_"
 
             End If
 
             'If a word starts with a number, replace it with an "A" to avoid an InPaws error
 
-            If Regex.Match(quilledverbname, number_alphabet_regex).Success Then
-                Dim replacement As String = "A" & quilledverbname
-                UpdateLog("Process 1Response table: InPaws rejects alphabetical words that start with numbers, so " & quilledverb & " " & replacement & " replaces " & quilledverb & " " & quilledverbname & ".")
-                quilledverbname = replacement
+            If Regex.Match(quillednoun, number_alphabet_regex).Success Then
+                Dim replacement As String = "A" & quillednoun
+                UpdateLog("Process 1Response table: InPaws rejects alphabetical words that start with numbers, so " & quilledverb & " " & replacement & " replaces " & quilledverb & " " & quillednoun & ".")
+                quillednoun = replacement
             End If
 
             If Regex.Match(quilledverb, number_alphabet_regex).Success Then
                 Dim replacement As String = "A" & quilledverb
-                UpdateLog("Process 1Response table: InPaws rejects alphabetical words that start with numbers, so " & replacement & " " & quilledverbname & " replaces " & quilledverb & " " & quilledverbname & ".")
+                UpdateLog("Process 1Response table: InPaws rejects alphabetical words that start with numbers, so " & replacement & " " & quillednoun & " replaces " & quilledverb & " " & quillednoun & ".")
                 quilledverb = replacement
             End If
 
 
-            qtpfile.WriteLine(vbTab & quilledverb & " " & quilledverbname & ": " & Trim(carrieddesc) & " " & Trim(carried) & ";")
+            qtpfile.WriteLine(vbTab & quilledverb & " " & quillednoun & ": " & Trim(quilledcondition) & " " & Trim(quilledlogic) & ";")
         Next
         qtpfile.WriteLine("}")
         qtpfile.WriteLine("")
@@ -299,12 +299,12 @@ Partial Public Class Form1
         qtpfile.WriteLine("{")
         For Each r In tblQTPStatus.Select("PAWStatus1or2 = 2")
             quilledverb = r.Item(0)
-            quilledverbname = r.Item(1)
-            carried = r.Item(2)
+            quillednoun = r.Item(1)
+            quilledlogic = r.Item(2)
             If IsDBNull(r.Item(4)) Then
-                carrieddesc = ""
+                quilledcondition = ""
             Else
-                carrieddesc = r.Item(4)
+                quilledcondition = r.Item(4)
             End If
 
             'check if verb is an illegal verb and if the _ placeholder is not defined in the table
@@ -316,32 +316,32 @@ Partial Public Class Form1
                 quilledverb = "_"
             End If
             'check for illegal nouns
-            If tblQTPEvent.Select("QuillEventVerb = '" & quilledverbname & "'").Length > 0 And Not quilledverbname = "_" And Not quilledverbname = "*" Then
+            If tblQTPEvent.Select("QuillEventVerb = '" & quillednoun & "'").Length > 0 And Not quillednoun = "_" And Not quillednoun = "*" Then
 
                 If boolverbose Then
-                    UpdateLog("Process 2 table: replaced illegal noun " & quilledverbname & " with placeholder.")
+                    UpdateLog("Process 2 table: replaced illegal noun " & quillednoun & " with placeholder.")
                 End If
-                quilledverbname = "_"
+                quillednoun = "_"
 
             End If
             'If a word starts with a number, replace it with an "A" to avoid an InPaws error
 
-            If Regex.Match(quilledverbname, number_alphabet_regex).Success Then
-                Dim replacement As String = "A" & quilledverbname
-                UpdateLog("Process 2Response table: InPaws rejects alphabetical words that start with numbers, so " & quilledverb & " " & replacement & " replaces " & quilledverb & " " & quilledverbname & ".")
-                quilledverbname = replacement
+            If Regex.Match(quillednoun, number_alphabet_regex).Success Then
+                Dim replacement As String = "A" & quillednoun
+                UpdateLog("Process 2Response table: InPaws rejects alphabetical words that start with numbers, so " & quilledverb & " " & replacement & " replaces " & quilledverb & " " & quillednoun & ".")
+                quillednoun = replacement
             End If
 
             If Regex.Match(quilledverb, number_alphabet_regex).Success Then
                 Dim replacement As String = "A" & quilledverb
-                UpdateLog("Process 2Response table: InPaws rejects alphabetical words that start with numbers, so " & replacement & " " & quilledverbname & " replaces " & quilledverb & " " & quilledverbname & ".")
+                UpdateLog("Process 2Response table: InPaws rejects alphabetical words that start with numbers, so " & replacement & " " & quillednoun & " replaces " & quilledverb & " " & quillednoun & ".")
                 quilledverb = replacement
             End If
 
 
-            qtpfile.WriteLine(vbTab & quilledverb & " " & quilledverbname & ": " & Trim(carrieddesc) & " " & Trim(carried) & ";")
+            qtpfile.WriteLine(vbTab & quilledverb & " " & quillednoun & ": " & Trim(quilledcondition) & " " & Trim(quilledlogic) & ";")
             ' Every process 2 entry is logged whether or not verbose logging is on.
-            UpdateLog("Process 2 table: Moved " & quilledverb & " " & quilledverbname & ": " & Trim(carrieddesc) & " " & Trim(carried) & " to Process 2")
+            UpdateLog("Process 2 table: Moved " & quilledverb & " " & quillednoun & ": " & Trim(quilledcondition) & " " & Trim(quilledlogic) & " to Process 2")
         Next
         qtpfile.WriteLine("}")
         qtpfile.WriteLine("")
@@ -357,12 +357,12 @@ Partial Public Class Form1
         Dim vocabIsNoun As String = "NOUN "
 
         For Each masterrow In tblQTPVocab.Rows
-            quillednoun = masterrow.Item(0)
+            quillednumber = masterrow.Item(0)
             quilledmessage = masterrow.Item(1)
 
             ' Synonyms are grouped by consecutive equal numbers, so the table must be ordered by
             ' number. Each group stays as one line that is written when the next number starts.
-            If quillednoun = lastnum Then
+            If quillednumber = lastnum Then
                 outline = outline & comma & """" & quilledmessage & """"
 
                 ' If any synonym of the group is a response verb, the whole group is written as
@@ -384,8 +384,8 @@ Partial Public Class Form1
                     vocabIsNoun = "VERB "
                 End If
 
-                outline = vbTab & vocabIsNoun & quillednoun & ":" & " " & """" & quilledmessage & """"
-                lastnum = quillednoun
+                outline = vbTab & vocabIsNoun & quillednumber & ":" & " " & """" & quilledmessage & """"
+                lastnum = quillednumber
             End If
         Next
 
@@ -398,28 +398,28 @@ Partial Public Class Form1
         qtpfile.WriteLine("}")
         qtpfile.WriteLine("")
 
-        quillednoun = ""
+        quillednumber = ""
         quilledverb = ""
-        quillID = ""
-        quillstatus = ""
+        quilleddesc = ""
+        quilledword = ""
 
         For Each masterrow In tblQTPObjects.Rows
-            quillednoun = masterrow.Item(0)
+            quillednumber = masterrow.Item(0)
             quilledverb = masterrow.Item(1)
-            quillID = masterrow.Item(2)
-            quillstatus = masterrow.Item(3)
+            quilleddesc = masterrow.Item(2)
+            quilledword = masterrow.Item(3)
 
-            'if quillstatus in the EVENT table, set the object to "_" as a noun
-            If tblQTPEvent.Select("QuillEventVerb = '" & quillstatus & "' AND QuillEventVerb <> '_' ").Length > 0 Then
-                UpdateLog("Removed " & quillstatus & " as an object word because it is also defined as a verb.")
-                quillstatus = "_"
+            'if quilledword in the EVENT table, set the object to "_" as a noun
+            If tblQTPEvent.Select("QuillEventVerb = '" & quilledword & "' AND QuillEventVerb <> '_' ").Length > 0 Then
+                UpdateLog("Removed " & quilledword & " as an object word because it is also defined as a verb.")
+                quilledword = "_"
             End If
 
             ' Unlike number_alphabet_regex, this is anchored at the start and also catches words
             ' made only of digits.
-            If Regex.Match(quillstatus, "^\d{1,4}").Success Then
-                UpdateLog("Removed " & quillstatus & " as an object word because it starts with a number, which causes an InPaws error.")
-                quillstatus = "_"
+            If Regex.Match(quilledword, "^\d{1,4}").Success Then
+                UpdateLog("Removed " & quilledword & " as an object word because it starts with a number, which causes an InPaws error.")
+                quilledword = "_"
             End If
 
             ' These location codes are mapped to the compiler's keywords. Any other value is
@@ -436,13 +436,13 @@ Partial Public Class Form1
                 quilledverb = "WORN"
             End If
 
-            qtpfile.WriteLine("OBJECT " & quillednoun)
+            qtpfile.WriteLine("OBJECT " & quillednumber)
             qtpfile.WriteLine("{")
-            qtpfile.WriteLine(vbTab & """" & quillID & """" & ";")
+            qtpfile.WriteLine(vbTab & """" & quilleddesc & """" & ";")
             qtpfile.WriteLine(vbTab & "INITIALLYAT " & quilledverb & ";")
             ' The second word is always "_" and the weight is always 1, whatever the source data
             ' holds.
-            qtpfile.WriteLine(vbTab & "WORDS " & quillstatus & " _" & ";")
+            qtpfile.WriteLine(vbTab & "WORDS " & quilledword & " _" & ";")
             qtpfile.WriteLine(vbTab & "WEIGHT 1" & ";")
             qtpfile.WriteLine("}")
             qtpfile.WriteLine("")
@@ -540,9 +540,9 @@ Partial Public Class Form1
         qtpfile.WriteLine("SYSMESSAGES")
         qtpfile.WriteLine("{")
         For Each masterrow In tblQTPSysMessages.Rows
-            quillednoun = masterrow.Item(0)
+            quillednumber = masterrow.Item(0)
             quilledmessage = masterrow.Item(1)
-            qtpfile.WriteLine(vbTab & quillednoun & ": """ & quilledmessage & """" & ";")
+            qtpfile.WriteLine(vbTab & quillednumber & ": """ & quilledmessage & """" & ";")
         Next
         qtpfile.WriteLine("}")
         qtpfile.WriteLine(My.Settings.QTPEnd)
