@@ -4,9 +4,6 @@ Imports System.Text.RegularExpressions
 Partial Public Class Form1
     Inherits System.Windows.Forms.Form
 
-#Region "Global Variables"
-#End Region
-
 #Region "Conversion"
     Function AdventuronLogic(file As StreamWriter, strLogic As String) As String
         Dim strCode As String = ""

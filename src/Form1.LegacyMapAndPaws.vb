@@ -228,7 +228,7 @@ Partial Public Class Form1
         ' already true before the call.
         If Not boolvalid Then
             If boolWrongVersion Then
-                MsgBox("The file " & filename & " is the wrong type of UnQuill file for " & My.Application.Info.Title & "." & vbCrLf & vbCrLf & "Please ensure the UnQuill file was created using the -TZ -V options.", MsgBoxStyle.Critical, My.Application.Info.Title)
+                MsgBox("The file " & filename & " is the wrong type of UnQuill file for " & My.Application.Info.Title & "." & vbCrLf & vbCrLf & UnQuillOptionsWarning, MsgBoxStyle.Critical, My.Application.Info.Title)
                 Exit Sub
             End If
             MsgBox("Cannot parse " & filename & "." & vbCrLf & vbCrLf & "Is it a valid UnQuill file?" & strSubtitle, MsgBoxStyle.Critical, My.Application.Info.Title)

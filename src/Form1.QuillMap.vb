@@ -377,7 +377,7 @@ Partial Public Class Form1
 
         If Not boolvalid Then
             If foundroom Then
-                MsgBox("The file " & filename & " is the wrong type of UnQuill file for " & My.Application.Info.Title & "." & vbCrLf & vbCrLf & "Please ensure the UnQuill file was created using the -TZ -V options.", vbCritical, My.Application.Info.Title)
+                MsgBox("The file " & filename & " is the wrong type of UnQuill file for " & My.Application.Info.Title & "." & vbCrLf & vbCrLf & UnQuillOptionsWarning, vbCritical, My.Application.Info.Title)
             Else
                 MsgBox("Cannot parse " & filename & "." & vbCrLf & vbCrLf & "Is it a valid UnQuill file?" & strMessage, vbCritical, My.Application.Info.Title)
             End If

@@ -586,7 +586,7 @@ Partial Public Class Form1
         If boolvalid = False Then
             If boolNotQuill = True Then
                 MsgBox("The file " & filename & " is the wrong type of UnQuill file for " & My.Application.Info.Title & "." & vbCrLf & vbCrLf &
-                       "Please ensure the UnQuill file was created using the -TZ -V options.", MsgBoxStyle.Critical, My.Application.Info.Title)
+                       UnQuillOptionsWarning, MsgBoxStyle.Critical, My.Application.Info.Title)
             ElseIf snaName <> "" Or LocationZeroText <> "" Then
                 PhoneHome()
             Else

@@ -6,8 +6,6 @@ Imports System.IO
 Partial Public Class Form1
 	Inherits System.Windows.Forms.Form
 
-	'Required by the Windows Form Designer
-
 	''' <summary>
 	''' Turns Avon colour codes into Adventuron ink markup and escapes the rest. An ink paired with
 	''' BRIGHT becomes ink n+8, e.g. &lt;BRIGHT&gt;&lt;INK=2&gt; becomes &lt;INK=10&gt;. Each later

@@ -300,7 +300,7 @@ Partial Public Class Form1
         If vercodestart > 0 And vercodeend > vercodestart Then
 
             strVerCodeNumber = Mid(latestversion, vercodestart + 11, vercodeend - vercodestart - 11)
-            arrVerCodeNum = strVerCodeNumber.Split(CType(".", Char))
+            arrVerCodeNum = strVerCodeNumber.Split("."c)
             verSplitter = arrVerCodeNum.Length - 1
 
             ' Walk the parts from last to first so the last part has weight 1, the one before it
@@ -447,8 +447,7 @@ Errhandler:
         psi2.UseShellExecute = False
         psi2.CreateNoWindow = True
 
-        Dim p As New Process
-        _conversionProcess = p
+        _conversionProcess = New Process
         _conversionProcess.StartInfo = psi2
         ' Without this the Exited event is never raised.
         _conversionProcess.EnableRaisingEvents = True
