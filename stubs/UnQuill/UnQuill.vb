@@ -1,4 +1,4 @@
-' Stand-in for the UnQuill decompiler, so that PawMac's ".sna drop" job can run where UnQuill can't
+' Stand-in for the UnQuill decompiler, so that a .sna dropped on PawMac can take UnQuill's step where UnQuill can't
 ' be had. It decompiles nothing: it checks that the file is a 48K snapshot and writes a small game
 ' listing in UnQuill's -tz -v layout whose location 0 text names the snapshot.
 Imports System.IO
