@@ -418,7 +418,7 @@ Partial Public Class Form1
 
                 SWlog.WriteLine(vbTab & "##" & strMatchColumnOne & " " & strMatchColumnTwo & ": " & Trim(strMatchCondition) & " " & Trim(strMatchLogic) & ";##")
                 SWlog.WriteLine(vbTab & ": match " & Chr(34) & strMatchColumnOne.ToLower & " " & strMatchColumnTwo.ToLower & Chr(34) & " {")
-                SWlog.WriteLine(AdventuronCondition(SWlog, Trim((strMatchCondition))))
+                SWlog.WriteLine(AdventuronCondition(SWlog, Trim(strMatchCondition)))
                 SWlog.WriteLine(AdventuronLogic(SWlog, Trim(strMatchLogic)))
                 ' The inner brace is closed only when the response text is non-empty.
                 If strMatchCondition <> "" Then

@@ -218,20 +218,20 @@ Partial Public Class Form1
                                 If (strSysMessage.Contains("{20}{1}") And Not strSysMessage.Contains("{20}{0}")) Then
                                     strSysMessage = strSysMessage & "{20}{0}"
                                 End If
-                                If Not strSysMessage.EndsWith(("{7}")) Then
+                                If Not strSysMessage.EndsWith("{7}") Then
                                     strSysMessage = strSysMessage & "{7}"
                                 End If
                                 UpdateLog("Added newline to end of system message " & strMessageNo & " so it will render correctly.")
                             End If
                             If strMessageNo = 17 Then
-                                If Not strSysMessage.EndsWith((" ")) Then
+                                If Not strSysMessage.EndsWith(" ") Then
                                     strSysMessage = strSysMessage & " "
                                 End If
                                 UpdateLog("Added a space to end of system message 17 so turns will render correctly.")
                             End If
                             'Add space after score message.
                             If strMessageNo = 21 Then
-                                If Not strSysMessage.EndsWith((" ")) Then
+                                If Not strSysMessage.EndsWith(" ") Then
                                     strSysMessage = strSysMessage & " "
                                 End If
                                 UpdateLog("Added a space to end of system message 21 so score will render correctly.")
